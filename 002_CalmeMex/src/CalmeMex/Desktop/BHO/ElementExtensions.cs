@@ -1,0 +1,73 @@
+using System.Collections.Generic;
+using System.Linq;
+using mshtml;
+
+namespace CalmeMex.Desktop.BHO
+{
+    public static class ElementExtensions
+    {
+        public static IEnumerable<IHTMLElement> getElementsByClass(this HTMLDocument doc, string className)
+        {
+            // className holds the classes separated by spaces, so the name is matched as a whole
+            // class, never as part of one. Example: "btn" matches "btn primary" but not "btn-x".
+            return doc.all
+                .Cast<IHTMLElement>()
+                .Where(e => e.className != null && e.className.Split(new[] { " " }, System.StringSplitOptions.RemoveEmptyEntries)
+                                                                    .Contains(className))
+                .ToList();
+        }
+
+        /// <param name="doc">the html document object to retrieved this extension by</param>
+        /// <param name="typeAndValue">mix of type and value of input that is seperated by "|" as where the first item describes its type and the second its value</param>
+        public static IEnumerable<IHTMLElement> getInputsByTypeAndValue(this HTMLDocument doc, string typeAndValue)
+        {
+            string[] input_attributes = {};
+            var input_list = doc.getElementsByTagName("input");
+            var elements = new List<IHTMLElement>();            
+            if (typeAndValue.Contains("|"))
+            {
+                // Empty pieces are removed, so "|value" becomes one piece and is treated as a type
+                // alone.
+                input_attributes = typeAndValue.Split(new [] {'|'}, System.StringSplitOptions.RemoveEmptyEntries);
+            }
+            else
+            {
+                input_attributes = new string[]{typeAndValue};
+            }
+
+            // Any failure here, such as an input with no type attribute, gives an empty list and
+            // not an exception.
+            if (input_attributes.Length == 2)
+            {
+                try
+                {
+                var anonymousAdd = input_list.Cast<object>()
+                                             .Where(elementTag => ((IHTMLElement) elementTag).getAttribute("type")
+                                                                                             .Equals(input_attributes[0])
+                            && ((IHTMLElement) elementTag).getAttribute("value")
+                                                          .Equals(input_attributes[1]));
+
+                elements.AddRange(anonymousAdd.Cast<IHTMLElement>());
+                
+                }catch
+                {
+                
+                }
+            }
+            else
+            {
+                // When the string is not exactly "type|value", only its first piece is used, and
+                // it is compared with the type attribute alone.
+                foreach (var elementTag in input_list)
+                {
+                    var elementAttribute = ((IHTMLElement) elementTag).getAttribute("type");
+                    if (elementAttribute.Equals(input_attributes[0]))
+                    {
+                        elements.Add((IHTMLElement)elementTag);
+                    }
+                }
+            }
+            return elements;
+        }
+    }
+}

@@ -1,0 +1,15 @@
+using System.Windows.Forms;
+using SHDocVw;
+
+namespace CalmeMex.Windows
+{
+    /// <summary>
+    /// Result of typing text into another window.
+    /// </summary>
+    public enum KeyInsertionResultsEnum
+    {
+        Ok,
+        WindowNotFound,
+        UnknownError
+    }
+}
