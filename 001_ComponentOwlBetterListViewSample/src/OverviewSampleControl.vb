@@ -88,7 +88,7 @@ Friend NotInheritable Class OverviewSampleControl
 			.Image = iconNotes,
 			.ForeColor = Color.Gray
 		}
-		AddTaskItem(listView, "Check Pete's tablet", TaskPriority.Normal, New DateTime(2011, 6, 20), 0, 0, Nothing)
+		AddTaskItem(listView, "Check Pete's tablet", TaskPriority.Medium, New DateTime(2011, 6, 20), 0, 0, Nothing)
 
 		' Without a date, the Date Created text is empty and the key is Date.MinValue, so the
 		' row sorts before any dated task.
@@ -97,10 +97,10 @@ Friend NotInheritable Class OverviewSampleControl
 		Dim itemB As BetterListViewItem = AddTaskItem(listView, "Issue no. 315: Tighten all the screws", TaskPriority.Low, New DateTime(2010, 5, 20), 45, 0, itemY)
 		AddTaskItem(listView, "Issue no. 316: Fix automatic backup", TaskPriority.Low, New DateTime(2010, 4, 7), 7, 0, itemY)
 
-		AddTaskItem(listView, "Replace fan in my notebook", TaskPriority.Normal, New DateTime(2011, 3, 10), 12, 0, Nothing)
+		AddTaskItem(listView, "Replace fan in my notebook", TaskPriority.Medium, New DateTime(2011, 3, 10), 12, 0, Nothing)
 
 		' Group index 1 is "Tasks for Susan". An index outside Groups throws.
-		AddTaskItem(listView, "Golf on Monday!", TaskPriority.Normal, New DateTime(2011, 7, 25), 7, 1, Nothing)
+		AddTaskItem(listView, "Golf on Monday!", TaskPriority.Medium, New DateTime(2011, 7, 25), 7, 1, Nothing)
 		Dim itemC As BetterListViewItem = AddTaskItem(listView, "Learn piano", TaskPriority.High, New DateTime(2004, 1, 28), 50, 1, Nothing)
 		AddTaskItem(listView, "Find a good teacher", TaskPriority.Low, New DateTime(2009, 3, 3), 60, 1, itemC)
 		AddTaskItem(listView, "Buy a digital piano", TaskPriority.Low, New DateTime(2008, 1, 16), 0, 1, itemC)
