@@ -70,6 +70,10 @@ Namespace Global.ComponentOwl.Samples
 			m_listView = listView
 			m_contentControl = If(contentControl, listView)
 			m_optionsControl = optionsControl
+			' Starting from the content's own size keeps its anchored children where its designer put them.
+			If IsResizable Then
+				Size = m_contentControl.Size
+			End If
 			m_contentControl.Dock = DockStyle.Fill
 			Controls.Add(m_contentControl)
 		End Sub
