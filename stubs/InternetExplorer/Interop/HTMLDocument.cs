@@ -149,7 +149,7 @@ namespace mshtml
                 set => Node.InnerHtml = HtmlDocument.HtmlEncode(value);
             }
 
-            public object getAttribute(string strAttributeName, int lFlags = 0)
+            public virtual object getAttribute(string strAttributeName, int lFlags = 0)
             {
                 return Node.GetAttributeValue(strAttributeName, null);
             }
@@ -169,6 +169,16 @@ namespace mshtml
         {
             public InputElement(HTMLDocument owner, HtmlNode node) : base(owner, node)
             {
+            }
+
+            /// <summary>
+            /// As in Internet Explorer, an input's type and value read as their defaults when the
+            /// page leaves them out.
+            /// </summary>
+            public override object getAttribute(string strAttributeName, int lFlags = 0)
+            {
+                var defaultValue = strAttributeName == "type" ? "text" : strAttributeName == "value" ? string.Empty : null;
+                return Node.GetAttributeValue(strAttributeName, defaultValue);
             }
 
             public bool @checked

@@ -4,10 +4,17 @@
 using System.Collections.Concurrent;
 using System.IO;
 using System.Net;
+using System.Runtime.InteropServices;
+
+// The type library whose types an add-on may embed (its DWebBrowserEvents2 handler types).
+[assembly: ImportedFromTypeLib("SHDocVw")]
+[assembly: Guid("eab22ac0-30c1-11cf-a7eb-0000c05bae0b")]
 
 namespace SHDocVw
 {
     public delegate void DWebBrowserEvents2_DocumentCompleteEventHandler(object pDisp, ref object URL);
+
+    public delegate void DWebBrowserEvents2_BeforeNavigate2EventHandler(object pDisp, ref object URL, ref object Flags, ref object TargetFrameName, ref object PostData, ref object Headers, ref bool Cancel);
 
     public interface IWebBrowser2
     {

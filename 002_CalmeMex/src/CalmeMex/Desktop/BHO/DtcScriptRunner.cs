@@ -50,7 +50,7 @@ namespace CalmeMex.Desktop.BHO
                     case CommandType.SetField:
                         ok = DoSetField(command);
                         break;
-                    case CommandType.Click:
+                    case CommandType.DoClick:
                         ok = DoClick(command);
                         break;
                     case CommandType.SetChecked:
@@ -150,11 +150,11 @@ namespace CalmeMex.Desktop.BHO
             {
                 element = Document.getElementsByClass(command.Lhs).ElementAtOrDefault(command.Index);
             }
-            else if (command.FindBy == FindByOption.Input)
+            else if (command.FindBy == FindByOption.TypeAndValue)
             {
                 element = Document.getInputsByTypeAndValue(command.Lhs).ElementAtOrDefault(command.Index);
             }
-            else if (command.FindBy == FindByOption.TagName)
+            else if (command.FindBy == FindByOption.Tag)
             {
                 element = Document.getElementsByTagName(command.Lhs).item(command.Index, Type.Missing);
             }

@@ -37,7 +37,7 @@ namespace CalmeMex.Desktop.BHO
                 {
                     try
                     {
-                        Connection = new HubConnection($"http://localhost:{port}/signalr");
+                        Connection = new HubConnection($"http://localhost:{port}/signalr", useDefaultUrl: false);
 
                         HubProxy = Connection.CreateHubProxy("messagingHub");
                         HubProxy.On<string>("RunScript", script =>
