@@ -296,9 +296,9 @@ namespace CalmeMex.Desktop.Client
             if (!_mainForm.DataIsLoaded)
                 return;
 
-            PopulateTemplateNavigatorGroup(applicationTemplateNavigator, BetterListViewView.SmallIcons);
+            PopulateTemplateNavigatorGroup(applicationTemplateNavigator, BetterListViewView.SmallIcon);
             // Workgroups are shown sorted by name.
-            PopulateWorkgroupNavigatorGroup(workgroupListControl, _mainForm.AllGroups.OrderBy(ks => ks.Name), BetterListViewView.SmallIcons);
+            PopulateWorkgroupNavigatorGroup(workgroupListControl, _mainForm.AllGroups.OrderBy(ks => ks.Name), BetterListViewView.SmallIcon);
         }
 
         void PopulateWorkgroupNavigatorGroup(WorkgroupList workgroupList, IEnumerable<DesktopWorkgroup> templates, BetterListViewView view)

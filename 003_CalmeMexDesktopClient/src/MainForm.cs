@@ -35,7 +35,6 @@ using CalmeMex.Windows.Native.Monitors;
 using CalmeMex.Windows.Native.Win32;
 using Syncfusion.Windows.Forms;
 using Syncfusion.Windows.Forms.Tools;
-using Syncfusion.Windows.Forms.Tools.ToolStripEx;
 
 #pragma warning disable 4014
 
@@ -501,9 +500,9 @@ namespace CalmeMex.Desktop.Client
 
             try
             {
-                if (ConnectionMonitor != null)
+                if (_monitor != null)
                 {
-                    ConnectionMonitor.Stop();
+                    _monitor.Stop();
                 }
             }
             catch (Exception ex)

@@ -1037,6 +1037,11 @@ namespace CalmeMex.Desktop.Client
 		private ToolStripSeparator toolStripSeparator1;
 		private ToolStripButton toolStripButtonConnect;
 		private System.Windows.Forms.ToolStripButton toolStripButtonLock;
+		private ToolStripButton toolStripButtonEdit;
+		private ToolStripButton toolStripButtonSettings;
+		private ToolStripButton toolStripButtonSignalRTest;
+		private ToolStripButton toolStripButton1;
+		private ToolStripButton toolStripButtonLogout;
 
 		/// <summary>
 		/// Required method for Designer support - do not modify
@@ -1061,6 +1066,11 @@ namespace CalmeMex.Desktop.Client
 			this.toolStripButtonLock = new System.Windows.Forms.ToolStripButton();
 			this.toolStripButtonPassword = new System.Windows.Forms.ToolStripButton();
 			this.toolStripButtonConnect = new System.Windows.Forms.ToolStripButton();
+			this.toolStripButtonEdit = new System.Windows.Forms.ToolStripButton();
+			this.toolStripButtonSettings = new System.Windows.Forms.ToolStripButton();
+			this.toolStripButtonSignalRTest = new System.Windows.Forms.ToolStripButton();
+			this.toolStripButton1 = new System.Windows.Forms.ToolStripButton();
+			this.toolStripButtonLogout = new System.Windows.Forms.ToolStripButton();
 			this.label1 = new System.Windows.Forms.Label();
 			this.bannerTextProvider1 = new Syncfusion.Windows.Forms.BannerTextProvider(this.components);
 			this.bookmarkList = new CalmeMex.Desktop.Client.Controls.BookmarkList();
@@ -1099,7 +1109,12 @@ namespace CalmeMex.Desktop.Client
             this.toolStripSeparator3,
             this.toolStripButtonLock,
             this.toolStripButtonPassword,
-            this.toolStripButtonConnect});
+            this.toolStripButtonConnect,
+            this.toolStripButtonEdit,
+            this.toolStripButtonSettings,
+            this.toolStripButtonSignalRTest,
+            this.toolStripButton1,
+            this.toolStripButtonLogout});
 			this.toolStripExLogout.Location = new System.Drawing.Point(0, 2);
 			this.toolStripExLogout.Margin = new System.Windows.Forms.Padding(2, 0, 2, 0);
 			this.toolStripExLogout.Name = "toolStripExLogout";
@@ -1242,6 +1257,56 @@ namespace CalmeMex.Desktop.Client
 			this.toolStripButtonConnect.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText;
 			this.toolStripButtonConnect.ToolTipText = "Connect to the server to allow adding and editing of logins.";
 			this.toolStripButtonConnect.Click += new System.EventHandler(this.toolStripButtonConnect_Click);
+			// 
+			// toolStripButtonEdit
+			// 
+			this.toolStripButtonEdit.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text;
+			this.toolStripButtonEdit.Name = "toolStripButtonEdit";
+			this.toolStripButtonEdit.Size = new System.Drawing.Size(81, 132);
+			this.toolStripButtonEdit.Text = "Edit Login";
+			this.toolStripButtonEdit.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
+			this.toolStripButtonEdit.ToolTipText = "Edit the selected login.";
+			this.toolStripButtonEdit.Click += new System.EventHandler(this.toolStripButtonEdit_Click);
+			// 
+			// toolStripButtonSettings
+			// 
+			this.toolStripButtonSettings.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text;
+			this.toolStripButtonSettings.Name = "toolStripButtonSettings";
+			this.toolStripButtonSettings.Size = new System.Drawing.Size(81, 132);
+			this.toolStripButtonSettings.Text = "Settings";
+			this.toolStripButtonSettings.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
+			this.toolStripButtonSettings.ToolTipText = "Change how the client starts, locks and shows your logins.";
+			this.toolStripButtonSettings.Click += new System.EventHandler(this.toolStripButtonSettings_Click);
+			// 
+			// toolStripButtonSignalRTest
+			// 
+			this.toolStripButtonSignalRTest.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text;
+			this.toolStripButtonSignalRTest.Name = "toolStripButtonSignalRTest";
+			this.toolStripButtonSignalRTest.Size = new System.Drawing.Size(81, 132);
+			this.toolStripButtonSignalRTest.Text = "Browser Link";
+			this.toolStripButtonSignalRTest.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
+			this.toolStripButtonSignalRTest.ToolTipText = "Show the browser add-ons connected to the client.";
+			this.toolStripButtonSignalRTest.Click += new System.EventHandler(this.toolStripButtonSignalRTest_Click);
+			// 
+			// toolStripButton1
+			// 
+			this.toolStripButton1.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text;
+			this.toolStripButton1.Name = "toolStripButton1";
+			this.toolStripButton1.Size = new System.Drawing.Size(81, 132);
+			this.toolStripButton1.Text = "Auto Change Passwords";
+			this.toolStripButton1.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
+			this.toolStripButton1.ToolTipText = "Run the change-password action of every login that has one.";
+			this.toolStripButton1.Click += new System.EventHandler(this.toolStripButton1_Click);
+			// 
+			// toolStripButtonLogout
+			// 
+			this.toolStripButtonLogout.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text;
+			this.toolStripButtonLogout.Name = "toolStripButtonLogout";
+			this.toolStripButtonLogout.Size = new System.Drawing.Size(81, 132);
+			this.toolStripButtonLogout.Text = "Logout";
+			this.toolStripButtonLogout.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
+			this.toolStripButtonLogout.ToolTipText = "Log out and return to the login page.";
+			this.toolStripButtonLogout.Click += new System.EventHandler(this.toolStripButtonLogout_Click);
 			// 
 			// label1
 			// 

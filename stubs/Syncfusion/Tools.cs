@@ -123,6 +123,11 @@ namespace Syncfusion.Windows.Forms.Tools
             }
         }
 
+        /// <summary>
+        /// Stored only: the ribbon's height follows MinimizePanel.
+        /// </summary>
+        public new Size MinimumSize { get; set; }
+
         public RibbonHeader Header { get; }
         public ToolStripDropDown OfficeMenu { get; }
         public RibbonSystemText SystemText { get; }
@@ -354,6 +359,7 @@ namespace Syncfusion.Windows.Forms.Tools
         }
 
         public Size BeforeTouchSize { get; set; }
+        public new AutoSizeMode AutoSizeMode { get; set; }
         public new Size PreferredSize { get; set; }
         public bool SizeToContent { get; set; }
         public bool ThemesEnabled { get; set; }

@@ -1,0 +1,42 @@
+using System;
+using System.Collections.Generic;
+
+namespace CalmeMex.Desktop.Client.Support
+{
+    /// <summary>
+    /// Removes an observer from its observable's list when disposed.
+    /// </summary>
+    public class Unsubscriber<T> : IDisposable
+    {
+        private readonly List<IObserver<T>> _observers;
+        private readonly IObserver<T> _observer;
+
+        public Unsubscriber(List<IObserver<T>> observers, IObserver<T> observer)
+        {
+            _observers = observers;
+            _observer = observer;
+        }
+
+        public void Dispose()
+        {
+            _observers.Remove(_observer);
+        }
+    }
+
+    public class UnsubscriberTemplate<T> : Unsubscriber<T>
+    {
+        public UnsubscriberTemplate(List<IObserver<T>> observers, IObserver<T> observer) : base(observers, observer)
+        {
+        }
+    }
+}
+
+namespace CalmeMex.Desktop.Client.Controls
+{
+    public class UnsubscriberWorkgroup<T> : Support.Unsubscriber<T>
+    {
+        public UnsubscriberWorkgroup(List<IObserver<T>> observers, IObserver<T> observer) : base(observers, observer)
+        {
+        }
+    }
+}
