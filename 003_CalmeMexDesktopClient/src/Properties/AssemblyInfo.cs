@@ -1,4 +1,5 @@
 using System.Reflection;
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 [assembly: AssemblyTitle("CalmeMex Desktop Client")]
@@ -7,4 +8,5 @@ using System.Runtime.InteropServices;
 [assembly: AssemblyProduct("CalmeMex Desktop Client")]
 [assembly: AssemblyCopyright("Copyright © CalmeMex")]
 [assembly: ComVisible(false)]
+[assembly: InternalsVisibleTo("CalmeMex.Tests")]
 [assembly: AssemblyVersion("1.0.*")]
