@@ -1,6 +1,7 @@
 // A small desktop program standing in for the desktop applications that the vault's logins start:
 // a login window whose user name and password fields take typed keys. Signing in shows what was
-// received in the title and in a "Welcome" window, and appends it to the file named by --out.
+// received in the title and opens a "Welcome" window, where a new password can be set; what each
+// received is also appended to the file named by --out.
 using System;
 using System.IO;
 using System.Windows.Forms;
@@ -24,16 +25,30 @@ namespace LoginApp
                 new Label { Left = 16, Top = 50, Width = 90, Text = "Password" }, password, signIn
             });
             form.AcceptButton = signIn;
-            signIn.Click += (sender, e) =>
+            void Report(string received)
             {
-                var received = $"user={userName.Text};password={password.Text}";
                 Console.WriteLine(received);
                 if (outFile != null)
                 {
                     File.AppendAllText(outFile, received + Environment.NewLine);
                 }
+            }
+
+            signIn.Click += (sender, e) =>
+            {
+                Report($"user={userName.Text};password={password.Text}");
                 form.Text = "Login App - signed in as " + userName.Text;
-                new Form { Text = "Welcome " + userName.Text, Width = 300, Height = 120, Owner = form }.Show();
+                var welcome = new Form { Text = "Welcome " + userName.Text, Width = 320, Height = 120, Owner = form };
+                var newPassword = new TextBox { Left = 110, Top = 16, Width = 180, UseSystemPasswordChar = true };
+                var change = new Button { Left = 110, Top = 48, Width = 120, Text = "Change Password" };
+                welcome.Controls.AddRange(new Control[] { new Label { Left = 8, Top = 18, Width = 100, Text = "New password" }, newPassword, change });
+                welcome.AcceptButton = change;
+                change.Click += (s, a) =>
+                {
+                    Report($"newpassword={newPassword.Text}");
+                    welcome.Text = "Password changed";
+                };
+                welcome.Show();
             };
             Application.Run(form);
         }

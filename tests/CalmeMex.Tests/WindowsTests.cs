@@ -92,6 +92,8 @@ namespace CalmeMex.Tests
                 form.Show();
                 var own = TestPrograms.WaitFor(() => Win32Helper.GetProcessWindows(Process.GetCurrentProcess().Id).FirstOrDefault(), w => w != IntPtr.Zero);
                 Win32Helper.SetWindowAsForeground(own);
+                // Programs that earlier tests ended may take a moment to lose their windows.
+                TestPrograms.WaitFor(KeyInsertion.FindPreviousWindow, w => w == IntPtr.Zero);
 
                 Assert.Equal(KeyInsertionResultsEnum.WindowNotFound, new KeyInsertion().InjectTextToPreviousWindows("alice"));
             }
