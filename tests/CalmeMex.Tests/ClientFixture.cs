@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Threading;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client;
 using CalmeMex.Desktop.Client.Controls;
@@ -15,7 +16,7 @@ namespace CalmeMex.Tests
     /// </summary>
     public sealed class ClientFixture : IDisposable
     {
-        private readonly Timer _answers = new Timer { Interval = 100 };
+        private readonly System.Windows.Forms.Timer _answers = new System.Windows.Forms.Timer { Interval = 100 };
         private readonly bool _ownsServer;
         private Func<Form, bool> _answer;
 
@@ -44,6 +45,7 @@ namespace CalmeMex.Tests
 
         public MainForm Start()
         {
+            SynchronizationContext.SetSynchronizationContext(new ThreadContext());
             Main = new MainForm();
             Main.Show();
             return Main;
@@ -103,6 +105,25 @@ namespace CalmeMex.Tests
                 button?.PerformClick();
                 return button != null;
             });
+        }
+
+        /// <summary>
+        /// Hands continuations to this test's thread, as WindowsFormsSynchronizationContext does
+        /// on the program's one UI thread; under Mono it keeps the thread that made it first, and
+        /// xunit may run each test on another.
+        /// </summary>
+        private sealed class ThreadContext : SynchronizationContext
+        {
+            private readonly Control _control = new Control();
+
+            public ThreadContext()
+            {
+                _control.CreateControl();
+            }
+
+            public override void Post(SendOrPostCallback d, object state) => _control.BeginInvoke(d, state);
+
+            public override void Send(SendOrPostCallback d, object state) => _control.Invoke(d, state);
         }
 
         public void Dispose()
