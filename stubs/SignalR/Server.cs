@@ -71,6 +71,7 @@ namespace Microsoft.AspNet.SignalR
     internal sealed class PersistentConnectionServer : IDisposable
     {
         private const int PollTimeoutMilliseconds = 30000;
+        private const int DisconnectTimeoutMilliseconds = 30000;
         private readonly HttpListener _listener = new HttpListener();
         private readonly string _path;
         private readonly Dictionary<string, ClientConnection> _connections = new Dictionary<string, ClientConnection>();
@@ -115,6 +116,7 @@ namespace Microsoft.AspNet.SignalR
             public readonly List<JObject> Pending = new List<JObject>();
             public HttpListenerResponse Poll;
             public Timer PollTimer;
+            public Timer GoneTimer;
         }
 
         private void Listen()
@@ -211,7 +213,7 @@ namespace Microsoft.AspNet.SignalR
                 ConnectionToken = connection.Id,
                 ConnectionId = connection.Id,
                 KeepAliveTimeout = (double?)null,
-                DisconnectTimeout = 30.0,
+                DisconnectTimeout = DisconnectTimeoutMilliseconds / 1000.0,
                 ConnectionTimeout = 110.0,
                 TryWebSockets = false,
                 ProtocolVersion = "2.0",
@@ -244,6 +246,7 @@ namespace Microsoft.AspNet.SignalR
             }
             lock (connection)
             {
+                connection.GoneTimer?.Dispose();
                 connection.Poll = response;
                 if (connection.Pending.Count > 0)
                 {
@@ -274,6 +277,7 @@ namespace Microsoft.AspNet.SignalR
             connection.PollTimer = null;
             var messages = connection.Pending.ToArray();
             connection.Pending.Clear();
+            connection.GoneTimer = new Timer(state => Abort(connection.Id, false), null, DisconnectTimeoutMilliseconds, Timeout.Infinite);
             Reply(response, 200, JsonConvert.SerializeObject(new { C = Interlocked.Increment(ref connection.MessageId).ToString(), M = messages }));
         }
 
@@ -361,14 +365,19 @@ namespace Microsoft.AspNet.SignalR
             }
         }
 
-        private void Abort(string token)
+        /// <summary>
+        /// Ends a connection that asked to stop or, after the disconnect timeout without a poll,
+        /// one whose client has gone.
+        /// </summary>
+        private void Abort(string token, bool stopCalled = true)
         {
             var connection = Find(token);
             if (connection == null)
             {
                 return;
             }
-            RunHubs(token, hub => hub.OnDisconnected(true));
+            connection.GoneTimer?.Dispose();
+            RunHubs(token, hub => hub.OnDisconnected(stopCalled));
             lock (_connections)
             {
                 _connections.Remove(connection.Id);

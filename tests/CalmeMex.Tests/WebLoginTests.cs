@@ -1,4 +1,6 @@
 using System.Linq;
+using System.Net;
+using System.Reflection;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client;
@@ -96,6 +98,29 @@ namespace CalmeMex.Tests
                 Assert.Equal(101, editor.Template.TemplateTypeId);
                 Assert.Equal("http://example.test/login", editor.Template.CommandLineArgs);
                 Assert.Equal("Example", editor.Template.ApplicationName);
+            }
+        }
+
+        [Fact]
+        public void ExitingFromTheTrayMenuAsksFirstAndThenStopsTheHub()
+        {
+            using (var client = new ClientFixture())
+            {
+                client.Start();
+                client.LogOn("alice", "alice-pass-2026");
+                client.Vault();
+                var exit = (ToolStripMenuItem)typeof(MainForm).GetField("exitDesktopClientToolStripMenuItem", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(client.Main);
+                var negotiate = $"http://localhost:{BhoSignalrServer.Port}/signalr/negotiate";
+
+                client.Answer("No");
+                exit.PerformClick();
+                Assert.False(client.Main.IsDisposed);
+                Assert.Contains("ConnectionId", new WebClient().DownloadString(negotiate));
+
+                client.Answer("Yes");
+                exit.PerformClick();
+                Assert.True(client.Main.IsDisposed);
+                Assert.Throws<WebException>(() => new WebClient().DownloadString(negotiate));
             }
         }
     }

@@ -86,7 +86,18 @@ namespace SHDocVw
                     var colon = line.IndexOf(':');
                     client.Headers[line.Substring(0, colon).Trim()] = line.Substring(colon + 1).Trim();
                 }
-                return client.DownloadString(url);
+                try
+                {
+                    return client.DownloadString(url);
+                }
+                catch (WebException e) when (e.Response != null)
+                {
+                    // As a browser does, an error status shows the page that came with it.
+                    using (var reader = new StreamReader(e.Response.GetResponseStream()))
+                    {
+                        return reader.ReadToEnd();
+                    }
+                }
             }
         }
     }
