@@ -321,7 +321,8 @@ namespace Syncfusion.Windows.Forms.Tools
         {
             base.OnLayout(levent);
             var x = Padding.Left;
-            var height = Math.Max(0, ClientSize.Height - 4);
+            // A fixed panel height, so that an AutoSize bar does not grow with its own panels.
+            const int height = 21;
             foreach (Control panel in Controls.Cast<Control>().Where(c => c.Visible).OrderBy(c => c.Location.X))
             {
                 var statusPanel = panel as StatusBarAdvPanel;

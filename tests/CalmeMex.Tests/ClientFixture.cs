@@ -45,6 +45,7 @@ namespace CalmeMex.Tests
 
         public MainForm Start()
         {
+            WindowsFormsSynchronizationContext.AutoInstall = false;
             SynchronizationContext.SetSynchronizationContext(new ThreadContext());
             Main = new MainForm();
             Main.Show();
@@ -109,8 +110,8 @@ namespace CalmeMex.Tests
 
         /// <summary>
         /// Hands continuations to this test's thread, as WindowsFormsSynchronizationContext does
-        /// on the program's one UI thread; under Mono it keeps the thread that made it first, and
-        /// xunit may run each test on another.
+        /// on the program's one UI thread; under Mono that one posts to the thread that made it
+        /// first, and xunit may run each test on another, so it is not installed here.
         /// </summary>
         private sealed class ThreadContext : SynchronizationContext
         {

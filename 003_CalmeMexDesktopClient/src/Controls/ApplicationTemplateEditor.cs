@@ -183,8 +183,9 @@ namespace CalmeMex.Desktop.Client.Controls
             textBoxPath.Name = "textBoxPath";
             Place(labelArguments, textBoxArguments, 104, "Arguments or URL");
             textBoxArguments.Name = "textBoxArguments";
-            Place(labelScript, textBoxScript, 136, "Login script", 64);
+            // Multiline comes before the size, so that Mono wraps the text at the box's width.
             textBoxScript.Multiline = true;
+            Place(labelScript, textBoxScript, 136, "Login script", 64);
             textBoxScript.Name = "textBoxScript";
             Place(labelGroup, comboBoxGroup, 208, "Grouped credential");
             comboBoxGroup.DropDownStyle = ComboBoxStyle.DropDownList;

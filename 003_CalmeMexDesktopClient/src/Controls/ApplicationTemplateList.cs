@@ -157,8 +157,9 @@ namespace CalmeMex.Desktop.Client.Controls
         {
             if (templates == null) return;
                 // Sorting applies to this snapshot only. The BindingList itself keeps its own
-                // order.
-                foreach (var t in templates.OrderBy(s => s.ApplicationName))
+                // order, except that the "request new" template (102) stays last, as the picker
+                // puts it.
+                foreach (var t in templates.OrderBy(s => s.TemplateTypeId == 102).ThenBy(s => s.ApplicationName))
                 {
                     DisplayTemplate(t);
                 }

@@ -7,7 +7,7 @@ namespace CalmeMex.Desktop.Client.Controls.Util
 {
     /// <summary>
     /// A titled panel holding one editor, with Save, Delete and Cancel buttons that raise its
-    /// events. Closing removes it from its parent.
+    /// events; Save and Delete show only when asked for. Closing removes it from its parent.
     /// </summary>
     public class EditorContainer : UserControl
     {
@@ -129,12 +129,14 @@ namespace CalmeMex.Desktop.Client.Controls.Util
             buttonSave.Name = "buttonSave";
             buttonSave.Size = new Size(88, 28);
             buttonSave.Text = "Save";
+            buttonSave.Visible = false;
             buttonSave.Click += buttonSave_Click;
 
             buttonDelete.Location = new Point(104, 6);
             buttonDelete.Name = "buttonDelete";
             buttonDelete.Size = new Size(88, 28);
             buttonDelete.Text = "Delete";
+            buttonDelete.Visible = false;
             buttonDelete.Click += buttonDelete_Click;
 
             buttonCancel.Location = new Point(200, 6);
