@@ -407,6 +407,7 @@ static void *watch_foreground(void *argument)
             hook->callback(hook, EVENT_SYSTEM_FOREGROUND, current, 0, 0, 0, 0);
         }
     }
+    free(hook);
     return NULL;
 }
 
@@ -430,8 +431,9 @@ int UnhookWinEvent(void *handle)
     {
         return 0;
     }
+    /* Not joined: a callback in progress may be waiting for the thread that unhooks. The
+       watching thread frees the hook when it ends. */
     hook->running = 0;
-    pthread_join(hook->thread, NULL);
-    free(hook);
+    pthread_detach(hook->thread);
     return 1;
 }

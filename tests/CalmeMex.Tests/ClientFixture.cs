@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client;
@@ -16,27 +18,59 @@ namespace CalmeMex.Tests
     /// </summary>
     public sealed class ClientFixture : IDisposable
     {
-        private readonly System.Windows.Forms.Timer _answers = new System.Windows.Forms.Timer { Interval = 100 };
+        private readonly System.Windows.Forms.Timer _timer = new System.Windows.Forms.Timer { Interval = 100 };
+        private readonly Queue<(Func<Form, bool> Matches, Action<Form> Act)> _answers = new Queue<(Func<Form, bool>, Action<Form>)>();
         private readonly bool _ownsServer;
-        private Func<Form, bool> _answer;
+        private DateTime _unanswered = DateTime.MaxValue;
 
-        public ClientFixture(ServerFixture server = null)
+        /// <summary>
+        /// A restart keeps the settings that the last client saved.
+        /// </summary>
+        public ClientFixture(ServerFixture server = null, bool restart = false)
         {
             _ownsServer = server == null;
             Server = server ?? new ServerFixture();
-            Settings.Default.Reset();
-            Settings.Default["MimevelServiceURI"] = Server.Uri;
-            _answers.Tick += (sender, e) =>
+            if (restart)
             {
-                foreach (var form in Application.OpenForms.Cast<Form>().ToList())
-                {
-                    if (_answer != null && form.Visible && _answer(form))
-                    {
-                        _answer = null;
-                    }
-                }
-            };
-            _answers.Start();
+                Settings.Default.Reload();
+            }
+            else
+            {
+                Settings.Default.Reset();
+            }
+            Settings.Default["MimevelServiceURI"] = Server.Uri;
+            _timer.Tick += (sender, e) => AnswerNext();
+            _timer.Start();
+        }
+
+        /// <summary>
+        /// Acts on the first shown form that the next answer matches, outside the timer's own
+        /// handler, so that a dialog it opens gets the answer after it. A modal form that no
+        /// answer takes for 20 seconds is closed, so that a test fails rather than hangs.
+        /// </summary>
+        private void AnswerNext()
+        {
+            var forms = Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToList();
+            if (_answers.Count > 0 && forms.FirstOrDefault(_answers.Peek().Matches) is Form form)
+            {
+                _unanswered = DateTime.MaxValue;
+                var act = _answers.Dequeue().Act;
+                form.BeginInvoke(new Action(() => act(form)));
+                return;
+            }
+            var modal = forms.LastOrDefault(f => f.Modal);
+            if (modal == null)
+            {
+                _unanswered = DateTime.MaxValue;
+            }
+            else if (_unanswered == DateTime.MaxValue)
+            {
+                _unanswered = DateTime.Now;
+            }
+            else if (DateTime.Now - _unanswered > TimeSpan.FromSeconds(20))
+            {
+                modal.Close();
+            }
         }
 
         public ServerFixture Server { get; }
@@ -87,25 +121,34 @@ namespace CalmeMex.Tests
         }
 
         /// <summary>
-        /// Acts on the next form (a dialog or a message box) that the client shows, from inside its
-        /// modal loop; the action says whether it took the form.
+        /// Acts on the next form of this type that the client shows, from inside its modal loop.
         /// </summary>
-        public void WhenShown(Func<Form, bool> action)
+        public void WhenShown<T>(Action<T> act) where T : Form
         {
-            _answer = action;
+            _answers.Enqueue((f => f is T, f => act((T)f)));
         }
 
         /// <summary>
-        /// Presses a button of the next message box (or dialog) that shows one with this text.
+        /// Presses a button of the next message box (or dialog) that shows one with this text,
+        /// and has this caption when one is given.
         /// </summary>
-        public void Answer(string buttonText)
+        public void Answer(string buttonText, string caption = null)
         {
-            WhenShown(form =>
-            {
-                var button = form.Controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", string.Empty) == buttonText);
-                button?.PerformClick();
-                return button != null;
-            });
+            Button ButtonOf(Form form) => form.Controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", string.Empty) == buttonText);
+            _answers.Enqueue((f => ButtonOf(f) != null && (caption == null || f.Text == caption), f => ButtonOf(f).PerformClick()));
+        }
+
+        /// <summary>
+        /// Whether every answer was used.
+        /// </summary>
+        public bool Answered => _answers.Count == 0;
+
+        /// <summary>
+        /// A designer field of a form or control, such as a tool strip button.
+        /// </summary>
+        public static T Field<T>(object owner, string name)
+        {
+            return (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
         }
 
         /// <summary>
@@ -129,7 +172,7 @@ namespace CalmeMex.Tests
 
         public void Dispose()
         {
-            _answers.Dispose();
+            _timer.Dispose();
             if (Main != null)
             {
                 if (SystemListener.VaultForm != null)

@@ -123,6 +123,7 @@ namespace CalmeMex.Tests
                     Assert.False(offline.Main.HasWebConnectivity);
                     Assert.True(offline.Main.BookmarkService.UserDataCache.IsReadOnly);
                     Assert.True(SystemListener.VaultForm.EditorsAreReadOnly);
+                    Assert.False(ClientFixture.Field<ToolStripItem>(SystemListener.VaultForm, "toolStripButtonAddBookmark").Enabled);
                     server.Start();
                 }
             }

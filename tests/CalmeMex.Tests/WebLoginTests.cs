@@ -1,6 +1,5 @@
 using System.Linq;
 using System.Net;
-using System.Reflection;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client;
@@ -109,7 +108,7 @@ namespace CalmeMex.Tests
                 client.Start();
                 client.LogOn("alice", "alice-pass-2026");
                 client.Vault();
-                var exit = (ToolStripMenuItem)typeof(MainForm).GetField("exitDesktopClientToolStripMenuItem", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(client.Main);
+                var exit = ClientFixture.Field<ToolStripMenuItem>(client.Main, "exitDesktopClientToolStripMenuItem");
                 var negotiate = $"http://localhost:{BhoSignalrServer.Port}/signalr/negotiate";
 
                 client.Answer("No");

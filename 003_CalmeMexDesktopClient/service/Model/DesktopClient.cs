@@ -53,18 +53,36 @@ namespace CalmeMex.Model.Common.DesktopClient
         [JsonIgnore]
         public byte[] BookmarkKey => EncryptionHelper.GetBookmarkKey();
 
+        /// <summary>
+        /// A changed user name or password marks the login modified, so that the next save stores
+        /// it.
+        /// </summary>
         [JsonIgnore]
         public string UserName
         {
             get => EncryptionHelper.Decrypt(EncryptedUserName);
-            set => EncryptedUserName = EncryptionHelper.Encrypt(value);
+            set
+            {
+                if (value != UserName)
+                {
+                    EncryptedUserName = EncryptionHelper.Encrypt(value);
+                    IsModified = true;
+                }
+            }
         }
 
         [JsonIgnore]
         public string Password
         {
             get => EncryptionHelper.Decrypt(EncryptedPassword);
-            set => EncryptedPassword = EncryptionHelper.Encrypt(value);
+            set
+            {
+                if (value != Password)
+                {
+                    EncryptedPassword = EncryptionHelper.Encrypt(value);
+                    IsModified = true;
+                }
+            }
         }
 
         [JsonIgnore]
