@@ -113,7 +113,9 @@ Friend NotInheritable Class OverviewSampleControl
 		listView.ColumnReorderMode = BetterListViewColumnReorderMode.AllSubItems
 		listView.FontColumns = WinFormsUtils.CreateFont(9)
 		listView.FontItems = WinFormsUtils.CreateFont(10)
+		listView.CheckBoxes = BetterListViewCheckBoxes.TwoState
 		' Label editing starts on a click on an item that is already selected.
+		listView.LabelEdit = True
 		listView.LabelEditActivation = BetterListViewLabelEditActivation.MouseClickOnSelected
 		listView.ShowGroups = True
 		listView.EndUpdate()
