@@ -11,6 +11,24 @@ namespace CalmeMex.Desktop.Client.Properties
     {
         public static Settings Default { get; } = (Settings)Synchronized(new Settings());
 
+        /// <summary>
+        /// Mono saves a user setting that still holds its default as an empty value, so each one
+        /// is assigned its own value before a save.
+        /// </summary>
+        public Settings()
+        {
+            SettingsSaving += (sender, e) =>
+            {
+                foreach (SettingsProperty property in Properties)
+                {
+                    if (property.Attributes[typeof(UserScopedSettingAttribute)] != null)
+                    {
+                        this[property.Name] = this[property.Name];
+                    }
+                }
+            };
+        }
+
         [ApplicationScopedSetting, DefaultSettingValue("CalmeMex.Desktop.Client.9F4C2A17")]
         public string ApplicationIdentifier => (string)this[nameof(ApplicationIdentifier)];
 
