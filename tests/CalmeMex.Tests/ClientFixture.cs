@@ -179,6 +179,9 @@ namespace CalmeMex.Tests
                 {
                     SystemListener.StopListeningToEvents();
                 }
+                // As closing the window does; a monitor left running would read the settings
+                // while the next test resets them.
+                Field<ConnectionMonitor>(Main, "_monitor")?.Stop();
                 Main.Dispose();
                 BhoSignalrServer.StopServer();
             }
