@@ -72,14 +72,9 @@ namespace CalmeMex.Desktop.Client.Controls
             _bookmark.Title = textBoxTitle.Text;
             _bookmark.CommandLineArgs = textBoxUrl.Text;
             _bookmark.AutoTypeExpression = textBoxScript.Text;
-            if (_bookmark.UserName != textBoxUserName.Text)
-            {
-                _bookmark.UserName = textBoxUserName.Text;
-            }
-            if (_bookmark.Password != textBoxPassword.Text)
-            {
-                _bookmark.Password = textBoxPassword.Text;
-            }
+            // The model marks the login modified only when a credential really changes.
+            _bookmark.UserName = textBoxUserName.Text;
+            _bookmark.Password = textBoxPassword.Text;
         }
 
         private void buttonChangePassword_Click(object sender, EventArgs e)

@@ -70,11 +70,10 @@ namespace CalmeMex.Desktop.Client.Controls
         {
             base.OnLoad(e);
             // Applied here because the dialogs set IsReadOnly after the bookmark.
-            foreach (var box in new Control[] { textBoxTitle, textBoxUserName, textBoxPathToApp, textBoxArguments, textBoxScript })
+            foreach (var box in new[] { textBoxTitle, textBoxUserName, textBoxPassword.TextBox, textBoxPathToApp, textBoxArguments, textBoxScript })
             {
-                ((TextBox)box).ReadOnly = IsReadOnly;
+                box.ReadOnly = IsReadOnly;
             }
-            textBoxPassword.TextBox.ReadOnly = IsReadOnly;
             comboBoxTemplate.Enabled = !IsReadOnly;
             buttonChangePassword.Enabled = !IsReadOnly;
         }
@@ -89,14 +88,9 @@ namespace CalmeMex.Desktop.Client.Controls
             _bookmark.PathToApp = textBoxPathToApp.Text;
             _bookmark.CommandLineArgs = textBoxArguments.Text;
             _bookmark.AutoTypeExpression = textBoxScript.Text;
-            if (_bookmark.UserName != textBoxUserName.Text)
-            {
-                _bookmark.UserName = textBoxUserName.Text;
-            }
-            if (_bookmark.Password != textBoxPassword.Text)
-            {
-                _bookmark.Password = textBoxPassword.Text;
-            }
+            // The model marks the login modified only when a credential really changes.
+            _bookmark.UserName = textBoxUserName.Text;
+            _bookmark.Password = textBoxPassword.Text;
         }
 
         private void comboBoxTemplate_SelectedIndexChanged(object sender, EventArgs e)

@@ -129,7 +129,6 @@ namespace CalmeMex.Desktop.Client.PluginInterface
             if (newPassword != null)
             {
                 bookmark.Password = newPassword;
-                bookmark.IsModified = true;
                 var saved = bookmarkService.SaveBookmarkDataAsync().Result;
                 log.Info($"Password of '{bookmark.Title}' changed; saved: {saved}");
             }
