@@ -100,8 +100,29 @@ namespace CalmeMex.Desktop.Client
             BookmarkEncryptionHelper.DecryptUsing = BookmarkEncryptionType.Advanced;
             BookmarkEncryptionHelper.EncryptUsing = BookmarkEncryptionType.Advanced;
             textBoxPassword.Text = string.Empty;
-            Close();
+            ShowMessage(string.Empty);
+            // Hidden, not closed: MainForm keeps this page and shows it again for the next logon.
+            Hide();
             await _mainForm.UserLoggedInSuccessfullyAsync(true);
+        }
+
+        /// <summary>
+        /// The online monitor's retry opens this page from a pool thread; it is shown on the thread
+        /// that owns it, as Windows does for a window of another thread. Mono stacks no hidden
+        /// window, so the page takes its place in front (MainForm brings it there) once shown.
+        /// </summary>
+        protected override void SetVisibleCore(bool value)
+        {
+            if (IsHandleCreated && InvokeRequired)
+            {
+                BeginInvoke(new Action(() => SetVisibleCore(value)));
+                return;
+            }
+            base.SetVisibleCore(value);
+            if (value)
+            {
+                UpdateZOrder();
+            }
         }
 
         private void ShowMessage(string message)

@@ -4,11 +4,14 @@ using System.Drawing;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client.Handlers;
 using CalmeMex.Desktop.Client.Properties;
+using CalmeMex.Desktop.Service.ServiceProvider;
 
 namespace CalmeMex.Desktop.Client
 {
     /// <summary>
-    /// Unlocks the client: OK only for the user's pass phrase.
+    /// Unlocks the client: OK only for the user's pass phrase. A lock kept from the last run, before
+    /// anyone has logged on, takes the pass phrase of the user it was set for, from their logon kept
+    /// on this computer.
     /// </summary>
     public class UnlockDtc : Form
     {
@@ -22,11 +25,22 @@ namespace CalmeMex.Desktop.Client
         {
             InitializeComponent();
             Text = Settings.Default.WhiteLabelName + " is Locked";
+            // The lock, saved across a restart, keeps whom it was set for.
+            var context = SystemListener.MainForm?.UserContext;
+            if (context != null && context.HasPassPhrase)
+            {
+                Settings.Default.LockedUserName = context.LoginResult.UserName;
+                Settings.Default.Save();
+            }
         }
 
         private void buttonUnlock_Click(object sender, EventArgs e)
         {
             var passPhrase = SystemListener.MainForm?.UserContext.PassPhraseText;
+            if (string.IsNullOrEmpty(passPhrase) && !string.IsNullOrEmpty(Settings.Default.LockedUserName))
+            {
+                passPhrase = OfflineStore.Read<LogonResponse>(Settings.Default.LockedUserName, "logon")?.PassPhraseText;
+            }
             if (!string.IsNullOrEmpty(passPhrase) && textBoxPassPhrase.Text == passPhrase)
             {
                 DialogResult = DialogResult.OK;

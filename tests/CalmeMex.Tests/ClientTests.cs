@@ -1,7 +1,13 @@
 using System.Linq;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client;
 using CalmeMex.Desktop.Client.Handlers;
+using CalmeMex.Desktop.Client.Properties;
+using CalmeMex.Desktop.Service.ServiceProvider;
+using CalmeMex.Model.Common;
+using CalmeMex.Model.Common.Enumerations;
+using Syncfusion.Windows.Forms.Tools;
 using Xunit;
 
 namespace CalmeMex.Tests
@@ -103,7 +109,85 @@ namespace CalmeMex.Tests
         }
 
         [Fact]
-        public void AnOfflineStartShowsTheCachedVaultReadOnly()
+        public void ALockKeptFromTheLastRunTakesOnlyThePassPhraseOfItsUser()
+        {
+            using (var server = new ServerFixture())
+            {
+                using (var locked = new ClientFixture(server))
+                {
+                    locked.Start();
+                    locked.LogOn("alice", "alice-pass-2026");
+                    locked.Vault();
+                    locked.WhenShown<UnlockDtc>(dialog => dialog.DialogResult = DialogResult.OK);
+                    locked.Main.LockApplication();
+                }
+                // As if the client had ended while locked.
+                Settings.Default.AppIsLocked = true;
+                Settings.Default.Save();
+                using (var client = new ClientFixture(server, restart: true))
+                {
+                    string refusal = null;
+                    var result = DialogResult.None;
+                    client.WhenShown<UnlockDtc>(dialog =>
+                    {
+                        var passPhrase = ClientFixture.Find<TextBox>(dialog, "textBoxPassPhrase");
+                        var button = ClientFixture.Find<Button>(dialog, "buttonUnlock");
+                        passPhrase.Text = "alice-pass-2026";
+                        button.PerformClick();
+                        refusal = ClientFixture.Find<Label>(dialog, "labelMessage").Text;
+                        passPhrase.Text = "alice pass phrase";
+                        button.PerformClick();
+                        result = dialog.DialogResult;
+                        dialog.DialogResult = DialogResult.OK;
+                    });
+                    client.Start();
+                    client.LogOn("alice", "alice-pass-2026");
+                    client.Vault();
+
+                    Assert.Equal("That is not your pass phrase.", refusal);
+                    Assert.Equal(DialogResult.OK, result);
+                    Assert.False(Settings.Default.AppIsLocked);
+                }
+            }
+        }
+
+        [Fact]
+        public void ALogonUpgradesLoginsStoredWithTheLegacyEncryption()
+        {
+            using (var server = new ServerFixture())
+            {
+                var alice = new UserPasswordLogonProvider("alice", "alice-pass-2026");
+                // The service's calls run off this thread, which the client's forms own.
+                Task.Run(async () =>
+                {
+                    var service = await server.LoadAsync((await server.LogonAsync(alice)).UserContext);
+                    BookmarkEncryptionHelper.EncryptUsing = BookmarkEncryptionType.Legacy;
+                    foreach (var bookmark in service.AllBookmarks)
+                    {
+                        bookmark.EncryptionHelper.SetEncryptedBookmarkKey(bookmark.BookmarkKey);
+                        bookmark.IsModified = true;
+                    }
+                    Assert.True((await service.SaveBookmarkDataAsync()).Successful);
+                    Assert.True((await server.LogonAsync(alice)).UserContext.EncryptionUpgradeRequired);
+                }).Wait();
+
+                using (var client = new ClientFixture(server))
+                {
+                    client.Start();
+                    client.LogOn("alice", "alice-pass-2026");
+                    Assert.Equal("web-secret", client.Vault().Bookmarks.Single(b => b.Title == "Example Web Login").Password);
+                    var status = ClientFixture.Field<StatusBarAdvPanel>(client.Main, "statusBarAdvPanelFeedback");
+                    Assert.Equal("Save Successful", TestPrograms.WaitFor(() => status.Text, text => text == "Save Successful"));
+                }
+
+                var logon = Task.Run(() => server.LogonAsync(alice)).Result;
+                Assert.False(logon.UserContext.EncryptionUpgradeRequired);
+                Assert.Equal("web-secret", Task.Run(() => server.LoadAsync(logon.UserContext)).Result.AllBookmarks.Single(b => b.Title == "Example Web Login").Password);
+            }
+        }
+
+        [Fact]
+        public void AnOfflineStartShowsTheCachedVaultReadOnlyUntilAnOnlineLogon()
         {
             using (var server = new ServerFixture())
             {
@@ -123,8 +207,15 @@ namespace CalmeMex.Tests
                     Assert.False(offline.Main.HasWebConnectivity);
                     Assert.True(offline.Main.BookmarkService.UserDataCache.IsReadOnly);
                     Assert.True(SystemListener.VaultForm.EditorsAreReadOnly);
-                    Assert.False(ClientFixture.Field<ToolStripItem>(SystemListener.VaultForm, "toolStripButtonAddBookmark").Enabled);
+                    var add = ClientFixture.Field<ToolStripItem>(SystemListener.VaultForm, "toolStripButtonAddBookmark");
+                    Assert.False(add.Enabled);
+
+                    // Back online, the monitor opens the login page again, in front of the vault.
                     server.Start();
+                    offline.LogOn("alice", "alice-pass-2026");
+                    Assert.True(TestPrograms.WaitFor(() => add.Enabled, enabled => enabled));
+                    Assert.True(offline.Main.HasWebConnectivity);
+                    Assert.False(SystemListener.VaultForm.EditorsAreReadOnly);
                 }
             }
         }

@@ -83,7 +83,8 @@ namespace CalmeMex.Tests
             var outFile = Path.GetTempFileName();
             var bmApp = Login("{NoAutoLogon}{Username}{ENTER}", outFile);
 
-            Assert.Equal(string.Empty, Launch(bmApp, outFile, 0));
+            // Waits as long as a typed line may take to arrive.
+            Assert.Equal(string.Empty, Launch(bmApp, outFile, 1));
             Assert.True(bmApp.ProcessId > 0);
             Assert.False(bmApp.Bookmark.HadLauncherError);
         }

@@ -190,40 +190,6 @@ namespace CalmeMex.Tests
                 server.Start();
             }
         }
-
-        [Fact]
-        public async Task UpgradesLegacyEncryptionToAdvanced()
-        {
-            using (var server = new ServerFixture())
-            {
-                var logon = await server.LogonAsync(new UserPasswordLogonProvider("alice", "alice-pass-2026"));
-                var service = await server.LoadAsync(logon.UserContext);
-                BookmarkEncryptionHelper.EncryptUsing = BookmarkEncryptionType.Legacy;
-                foreach (var bookmark in service.AllBookmarks)
-                {
-                    bookmark.EncryptionHelper.SetEncryptedBookmarkKey(bookmark.BookmarkKey);
-                    bookmark.IsModified = true;
-                }
-                Assert.True((await service.SaveBookmarkDataAsync()).Successful);
-
-                logon = await server.LogonAsync(new UserPasswordLogonProvider("alice", "alice-pass-2026"));
-                Assert.True(logon.UserContext.EncryptionUpgradeRequired);
-                Assert.True(logon.UserContext.EncryptionUpgradePossible);
-                BookmarkEncryptionHelper.DecryptUsing = BookmarkEncryptionType.Legacy;
-                service = await server.LoadAsync(logon.UserContext);
-                foreach (var bookmark in service.AllBookmarks)
-                {
-                    bookmark.EncryptionHelper.SetEncryptedBookmarkKey(bookmark.BookmarkKey);
-                    bookmark.IsModified = true;
-                }
-                Assert.True((await service.SaveBookmarkDataAsync()).Successful);
-
-                logon = await server.LogonAsync(new UserPasswordLogonProvider("alice", "alice-pass-2026"));
-                Assert.False(logon.UserContext.EncryptionUpgradeRequired);
-                service = await server.LoadAsync(logon.UserContext);
-                Assert.Equal("web-secret", service.AllBookmarks.Single(b => b.Title == "Example Web Login").Password);
-            }
-        }
     }
 
     [Collection("Service")]

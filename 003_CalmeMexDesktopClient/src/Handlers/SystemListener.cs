@@ -42,7 +42,8 @@ namespace CalmeMex.Desktop.Client.Handlers
       }
 
       // VaultForm must be set before this, since its handler is what gets attached to the OS hook
-      // events.
+      // events. Each logon starts listening, so a second one (online after offline) replaces the first.
+      HookManager.OnWinHookEvent -= VaultForm.HookManager_WinHookEvent;
       HookManager.OnWinHookEvent += VaultForm.HookManager_WinHookEvent;
       log.Debug("Started listening to OS events");
     }

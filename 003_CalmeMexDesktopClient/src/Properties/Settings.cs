@@ -46,6 +46,16 @@ namespace CalmeMex.Desktop.Client.Properties
             set => this[nameof(AppIsLocked)] = value;
         }
 
+        /// <summary>
+        /// The user whom the lock in force was set for.
+        /// </summary>
+        [UserScopedSetting, DefaultSettingValue("")]
+        public string LockedUserName
+        {
+            get => (string)this[nameof(LockedUserName)];
+            set => this[nameof(LockedUserName)] = value;
+        }
+
         [UserScopedSetting, DefaultSettingValue("False")]
         public bool SkipADLogin
         {
