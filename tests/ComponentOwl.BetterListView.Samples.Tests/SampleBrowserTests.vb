@@ -1,6 +1,10 @@
 Imports ComponentOwl.BetterListView.Samples.VB
 Imports ComponentOwl.Samples
 
+' The tests share the X display and libgdiplus, which crashes when two threads draw or measure
+' text at once, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class SampleBrowserTests
 
 	<Fact>

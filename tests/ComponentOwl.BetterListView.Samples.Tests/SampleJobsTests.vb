@@ -172,6 +172,39 @@ Public Class SampleJobsTests
 	End Sub
 
 	<Fact>
+	Public Sub DataBindingLabelEditsReachTheSourceAndSortByTheirNewValue()
+		Dim sample As SampleControl = Open("Data Binding")
+		Dim listView As BetterListView = sample.ListView
+		Dim grid As DataGridView = sample.ContentControl.Controls.OfType(Of DataGridView)().Single()
+
+		Find(sample.OptionsControl, "radioButtonDataSoureDataTable").PerformClick()
+		Dim item As BetterListViewItem = listView.Items(1)
+		Click(listView, Centre(item.Bounds.BoundsOuter))
+		EditSelected(listView, 1, "Ana T", Keys.Enter)
+		Assert.Same(item, listView.Items(1))
+		Assert.Equal("Ana T", CType(listView.DataSource, DataTable).Rows(1)("ContactName"))
+		Assert.Equal("Ana T", grid.Rows(1).Cells("ContactName").Value)
+
+		Find(sample.OptionsControl, "radioButtonDataSourceListPerson").PerformClick()
+		Click(listView, Centre(listView.Items(2).Bounds.BoundsOuter))
+		EditSelected(listView, 1, "33", Keys.Enter)
+		Click(listView, Header(listView, 1))
+		Assert.Equal({"Joshua Grant", "Alice Bowman", "Oleg Kandinskij", "Norman Osbourne", "Lucy Linsey"}, listView.Items.Select(Function(i) i.Text))
+	End Sub
+
+	<Fact>
+	Public Sub ALinkReactsOnlyOnItsText()
+		Dim listView As BetterListView = Open("Links").ListView
+		Dim bounds As BetterListViewItemBounds = listView.Items(0).Bounds
+		Dim text As Rectangle = bounds.SubItemBounds(0).BoundsText
+		For Each point As Point In {New Point(bounds.BoundsOuter.Right - 10, text.Top + 2), Centre(text)}
+			Raise(listView, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, point.X, point.Y, 0))
+			Click(listView, point)
+		Next
+		Assert.Single(shown)
+	End Sub
+
+	<Fact>
 	Public Sub LabelEditOfABirthDateReKeysItAndEscapeCancels()
 		Dim listView As BetterListView = Open("Label Edit").ListView
 		Dim item As BetterListViewItem = listView.Items(1)
