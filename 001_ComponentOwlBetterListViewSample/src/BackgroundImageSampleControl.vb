@@ -47,8 +47,7 @@ Friend NotInheritable Class BackgroundImageSampleControl
         listView.Items.Add("chopped coriander, basmati rice and naan bread")
         listView.AutoSizeItemsInDetailsView = True
         listView.Font = WinFormsUtils.CreateFont(12)
-        ' This replaces the Details view set earlier, so the sample is displayed in List view.
-        listView.View = BetterListViewView.List
+        listView.View = BetterListViewView.Details
         listView.EndUpdate()
 
         ' Show BetterListView in the SampleControl and use additional options provided by samples library

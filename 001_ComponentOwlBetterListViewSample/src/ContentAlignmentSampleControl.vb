@@ -111,8 +111,8 @@ Friend NotInheritable Class ContentAlignmentSampleControl
 				.Image = imageItem _
 			 }, _
 			 New BetterListViewItem("Image after text") With { _
-				.AlignHorizontalImage = BetterListViewImageAlignmentHorizontal.Left, _
-				.AlignVerticalImage = BetterListViewImageAlignmentVertical.Above, _
+				.AlignHorizontalImage = BetterListViewImageAlignmentHorizontal.Right, _
+				.AlignVerticalImage = BetterListViewImageAlignmentVertical.Middle, _
 				.Group = listView.Groups(0), _
 				.Image = imageItem _
 			 }, _

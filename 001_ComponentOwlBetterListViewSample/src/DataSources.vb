@@ -85,7 +85,9 @@ Friend NotInheritable Class DataSources
     ' Create data source
     Dim customerDataSet As New DataSet("Northwind")
     ' Only the first table read from the XML is bound. The column names below must exist in it.
-    customerDataSet.ReadXml(Assembly.GetExecutingAssembly().GetManifestResourceStream(DataSources.PathDataTable))
+    Using stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(DataSources.PathDataTable)
+      customerDataSet.ReadXml(stream)
+    End Using
 
     dataSource = customerDataSet.Tables(0)
 

@@ -316,6 +316,7 @@ Friend NotInheritable Class GroupsOptionsControl
 
         Me.listView.ShowGroups = CurrentShowGroups
         Me.listView.ShowEmptyGroups = CurrentShowEmptyGroups
+        Me.listView.ShowGroupExpandButtons = CurrentShowExpandButtons
         Me.listView.ShowDefaultGroupHeader = CurrentShowDefaultGroupHeader
 
         Dim view As BetterListViewView

@@ -43,6 +43,7 @@ Partial Friend NotInheritable Class LabelEditContentControl
 		Me.listView.View = BetterListViewView.Details
 		listView.EndUpdate()
 
+		AddHandler Me.listView.AfterLabelEditCancel, New BetterListViewLabelEditCancelEventHandler(AddressOf ListViewAfterLabelEditCancel)
 		AddHandler Me.listView.AfterLabelEdit, New BetterListViewLabelEditEventHandler(AddressOf ListViewAfterLabelEdit)
 	End Sub
 
@@ -75,6 +76,14 @@ Partial Friend NotInheritable Class LabelEditContentControl
 
 		End Select
 	End Function
+
+	''' <summary>
+	''' A Birthdate (column 1) that is not a date is not stored: the old text and key stay.
+	''' </summary>
+	Private Sub ListViewAfterLabelEditCancel(sender As Object, eventArgs As BetterListViewLabelEditCancelEventArgs)
+		Dim birthdate As DateTime
+		eventArgs.CancelEdit = eventArgs.SubItem.Index = 1 AndAlso Not DateTime.TryParse(eventArgs.Label, birthdate)
+	End Sub
 
 	''' <summary>
 	''' After an edit in the Birthdate column (index 1), the text is parsed back into the key so

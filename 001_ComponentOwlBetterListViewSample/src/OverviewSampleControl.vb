@@ -78,16 +78,17 @@ Friend NotInheritable Class OverviewSampleControl
 		})
 
 		Dim itemX As BetterListViewItem
-		' Rows are appended in call order. A parent item only swaps in the subtask icon and
-		' leaves Group empty. Sub-tasks follow their parent only because they are added right
-		' after it.
+		' Rows are appended in call order. A sub-task takes its parent's group and the subtask
+		' icon. Sub-tasks follow their parent only because they are added right after it.
 		Dim itemA As BetterListViewItem = AddTaskItem(listView, "Fix cofee machine in sales dept", TaskPriority.High, New DateTime(2011, 7, 1), 33, 0, Nothing)
 
 		itemX = New BetterListViewItem("Notes: Maybe some rock-hard beans stuck in it.") With {
 			.Font = New Font("Tahoma", 9.0F, FontStyle.Italic),
 			.Image = iconNotes,
-			.ForeColor = Color.Gray
+			.ForeColor = Color.Gray,
+			.Group = itemA.Group
 		}
+		listView.Items.Add(itemX)
 		AddTaskItem(listView, "Check Pete's tablet", TaskPriority.Medium, New DateTime(2011, 6, 20), 0, 0, Nothing)
 
 		' Without a date, the Date Created text is empty and the key is Date.MinValue, so the
@@ -234,7 +235,7 @@ Friend NotInheritable Class OverviewSampleControl
 		' UseItemStyleForSubItems is off so the item's style does not replace the sub-items'
 		' own alignment and images.
 		Dim item As New BetterListViewItem(name) With {
-			.Group = If(parentTaskItem IsNot Nothing, Nothing, listView.Groups(groupIndex)),
+			.Group = If(parentTaskItem IsNot Nothing, parentTaskItem.Group, listView.Groups(groupIndex)),
 			.Image = If(parentTaskItem IsNot Nothing, iconSubtask, iconTask),
 			.UseItemStyleForSubItems = False
 		}

@@ -135,6 +135,7 @@ Friend NotInheritable Class TaskListView
 						graphics.IntersectClip(columnBounds)
 						graphics.DrawString(text, subItem.Font, brushText, CSng(columnBounds.Left + (columnBounds.Width - textSize.Width >> 1)), CSng(columnBounds.Top + (columnBounds.Height - textSize.Height >> 1)))
 						graphics.Clip = clip
+						clip.Dispose()
 						brushText.Dispose()
 					End If
 				Case TaskListViewColumnType.PercentDone

@@ -1,8 +1,10 @@
+using System;
 using System.IO;
 using System.Linq;
 using CalmeMex.Desktop.BHO;
 using CalmeMex.Windows.Scripting;
 using CalmeMex.Windows.Scripting.Web;
+using Microsoft.Win32;
 using mshtml;
 using SHDocVw;
 using Xunit;
@@ -102,6 +104,20 @@ namespace CalmeMex.Tests
             Assert.Equal(new[] { "user=alice", "password=s3cret" }, document.FormFields().ToArray());
             Assert.Equal(0, addOn.SetSite(null));
             File.Delete(file);
+        }
+
+        [Fact]
+        public void RegistersAgainOverItsOwnKeyAndUnregisters()
+        {
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()));
+            var ourKey = BHO.BHOKEYNAME + "\\" + typeof(BHO).GUID.ToString("B");
+
+            BHO.RegisterBHO(typeof(BHO));
+            BHO.RegisterBHO(typeof(BHO));
+            Assert.Equal(1, Registry.LocalMachine.OpenSubKey(ourKey).GetValue("NoExplorer"));
+
+            BHO.UnregisterBHO(typeof(BHO));
+            Assert.Null(Registry.LocalMachine.OpenSubKey(ourKey));
         }
     }
 }

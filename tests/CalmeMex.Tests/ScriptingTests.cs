@@ -56,6 +56,9 @@ namespace CalmeMex.Tests
             Assert.Equal(-1, new DtcWebScript("{SetField #u}a{End}").TimeOutInSeconds);
             Assert.True(new DtcWebScript("{NoAutoLogon}{End}").NoAutoLogon);
             Assert.False(new DtcWebScript("{SetField #u}a{End}").NoAutoLogon);
+            var script = new DtcWebScript("{ReplayTimeout}30{End}{NoAutoLogon}{End}{SetField #u}a{End}");
+            Assert.True(script.NoAutoLogon);
+            Assert.Equal("u", ((ScriptCommand)script.Commands.Single()).Lhs);
         }
     }
 

@@ -89,6 +89,8 @@ Public Class SampleJobsTests
 	<Fact>
 	Public Sub OverviewKeepsTaskNameFirstAndMovesOtherColumns()
 		Dim listView As BetterListView = Open("Overview").ListView
+		Dim task As Func(Of String, BetterListViewItem) = Function(text) listView.Items.Single(Function(i) i.Text = text)
+		Assert.Same(task("Learn piano").Group, task("Buy a digital piano").Group)
 
 		Drag(listView, Header(listView, 1), Header(listView, 0))
 		Assert.Equal("Task Name", listView.Columns(0).Text)
@@ -205,6 +207,13 @@ Public Class SampleJobsTests
 	End Sub
 
 	<Fact>
+	Public Sub GroupsShowExpandButtonsAsTheOptionSays()
+		Dim sample As SampleControl = Open("Groups")
+		Find(sample.OptionsControl, "checkBoxShowExpandButtons").Checked = False
+		Assert.False(sample.ListView.ShowGroupExpandButtons)
+	End Sub
+
+	<Fact>
 	Public Sub LabelEditOfABirthDateReKeysItAndEscapeCancels()
 		Dim listView As BetterListView = Open("Label Edit").ListView
 		Dim item As BetterListViewItem = listView.Items(1)
@@ -212,6 +221,9 @@ Public Class SampleJobsTests
 
 		EditSelected(listView, 1, "01/01/1990", Keys.Enter)
 		Assert.Equal(New Date(1990, 1, 1), item.SubItems(1).Key)
+		EditSelected(listView, 1, "not a date", Keys.Enter)
+		Assert.Equal(New Date(1990, 1, 1), item.SubItems(1).Key)
+		Assert.Equal("01/01/1990", item.SubItems(1).Text)
 
 		EditSelected(listView, 0, "Nobody", Keys.Escape)
 		Assert.Equal("Jan Hejda", item.Text)

@@ -94,7 +94,7 @@ namespace CalmeMex.Windows.Scripting.Desktop
                         foreach (var part in partList)
                         {
                             // Now split the key/value pairs
-                            var keywordValuePair = part.Split('=');
+                            var keywordValuePair = part.Split(new[] { '=' }, 2);
 
                             // Option names are case-insensitive; a missing "=" throws on [1] and
                             // is caught below.

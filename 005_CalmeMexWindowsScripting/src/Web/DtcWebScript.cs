@@ -90,16 +90,13 @@ namespace CalmeMex.Windows.Scripting.Web
                         {
                             if (int.TryParse(value, out Int32 timeout))
                                 TimeOutInSeconds = timeout;
-                            // This break leaves the foreach, so every entry after a ReplayTimeout
-                            // line is skipped.
-                            break;
+                            // A setting, not a command: the entries after it are still parsed.
+                            continue;
                         }
                         else if (command == Tokens.NoAutoLogonCommandName)
                         {
                             NoAutoLogon = true;
-                            // Also leaves the foreach; entries after NoAutoLogon are never parsed
-                            // or added.
-                            break;
+                            continue;
                         }
                         else
                         {

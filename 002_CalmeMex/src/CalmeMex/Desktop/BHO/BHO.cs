@@ -205,7 +205,7 @@ namespace CalmeMex.Desktop.BHO
                               Registry.LocalMachine.CreateSubKey(BHOKEYNAME);
 
             var guid = type.GUID.ToString("B");
-            var ourKey = registryKey.OpenSubKey(guid) ?? registryKey.CreateSubKey(guid);
+            var ourKey = registryKey.OpenSubKey(guid, true) ?? registryKey.CreateSubKey(guid);
 
             // NoExplorer keeps Windows Explorer from loading the object; only Internet Explorer
             // does.
@@ -225,6 +225,7 @@ namespace CalmeMex.Desktop.BHO
             // Passing false means a missing subkey is not treated as an error, so unregistering
             // twice is harmless.
             registryKey?.DeleteSubKey(guid, false);
+            registryKey?.Close();
         }
 
         // ReSharper disable once UnusedMember.Global

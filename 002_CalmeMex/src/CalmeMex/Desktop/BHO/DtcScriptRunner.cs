@@ -87,8 +87,9 @@ namespace CalmeMex.Desktop.BHO
                 Browser.Navigate(Document.url, null, "_self", null, header);
                 return true;
             }
-            catch (Exception)
+            catch (Exception e)
             {
+                ErrorMessage = e.Message;
                 Status = DtcRunnerStatus.FinishedError;
                 CommandWithError = command;
                 return false;

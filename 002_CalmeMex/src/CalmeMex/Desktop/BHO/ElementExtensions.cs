@@ -35,17 +35,17 @@ namespace CalmeMex.Desktop.BHO
                 input_attributes = new string[]{typeAndValue};
             }
 
-            // Any failure here, such as an input with no type attribute, gives an empty list and
-            // not an exception.
+            // An input with no type or value attribute simply does not match; any other failure
+            // here gives an empty list and not an exception.
             if (input_attributes.Length == 2)
             {
                 try
                 {
                 var anonymousAdd = input_list.Cast<object>()
-                                             .Where(elementTag => ((IHTMLElement) elementTag).getAttribute("type")
-                                                                                             .Equals(input_attributes[0])
-                            && ((IHTMLElement) elementTag).getAttribute("value")
-                                                          .Equals(input_attributes[1]));
+                                             .Where(elementTag => Equals(((IHTMLElement) elementTag).getAttribute("type"),
+                                                                         input_attributes[0])
+                            && Equals(((IHTMLElement) elementTag).getAttribute("value"),
+                                      input_attributes[1]));
 
                 elements.AddRange(anonymousAdd.Cast<IHTMLElement>());
                 
@@ -61,7 +61,7 @@ namespace CalmeMex.Desktop.BHO
                 foreach (var elementTag in input_list)
                 {
                     var elementAttribute = ((IHTMLElement) elementTag).getAttribute("type");
-                    if (elementAttribute.Equals(input_attributes[0]))
+                    if (Equals(elementAttribute, input_attributes[0]))
                     {
                         elements.Add((IHTMLElement)elementTag);
                     }
