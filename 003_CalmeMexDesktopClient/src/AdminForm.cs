@@ -194,7 +194,10 @@ namespace CalmeMex.Desktop.Client
                         var caption = "Invalid Template";
                         const string message = "The template does not have a path set so will be flagged as invalid.";
                         MessageBox.Show(this, message, caption, MessageBoxButtons.OK, MessageBoxIcon.Stop);
-                        newTemplate.ApplicationName = "(Invalid) " + newTemplate.ApplicationName;
+                        if (!newTemplate.ApplicationName.StartsWith("(Invalid) "))
+                        {
+                            newTemplate.ApplicationName = "(Invalid) " + newTemplate.ApplicationName;
+                        }
                     }
 
                     // The edits are copied into the original object rather than replacing it, so
@@ -220,9 +223,10 @@ namespace CalmeMex.Desktop.Client
             }
             catch(Exception ex)
             {
-                // The exception is logged and swallowed. A failure before the forced close leaves
-                // the editor open with its edits.
-                log.Debug($"Unexpected exception in template_saveChanges.  Msg: {ex.Message}");
+                // The exception is logged and shown. A failure before the forced close leaves the
+                // editor open with its edits.
+                log.Error("Unexpected exception in template_saveChanges", ex);
+                MessageBox.Show(this, "The template could not be saved.  The error was:\r\n\r\n" + ex.Message, "Error Saving Template", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
         }
 
@@ -326,11 +330,15 @@ namespace CalmeMex.Desktop.Client
             }
         }
         /// <summary>
-        /// Keeps _currentTemplate in step with the list, so EditTemplate may find it already set.
+        /// Keeps _currentTemplate in step with the list, so EditTemplate may find it already set;
+        /// while an editor is open, its template stays current until the editor closes.
         /// </summary>
         public void OnNext(DesktopApplicationTemplate value)
         {
-            _currentTemplate = value;
+            if (_currentEditorContainer?.Parent == null)
+            {
+                _currentTemplate = value;
+            }
         }
 
 

@@ -76,7 +76,10 @@ namespace CalmeMex.Desktop.Client
             var logonService = _mainForm.LogonService;
             logonService.Provider = new UserPasswordLogonProvider(userName, password);
             _mainForm.BookmarkService = new BookmarkService(_mainForm.UserContext, Settings.Default.BookmarkProviderType, Settings.Default.ReadOnlyIfCacheLoad);
-            _mainForm.ValidateBookmarkService();
+            if (!_mainForm.ValidateBookmarkService())
+            {
+                return;
+            }
             logonService.UserContext.LogonType = AdDesktopLogonType.UserPassword;
             logonService.UserContext.ServiceUri = Settings.Default.MimevelServiceURI;
 
@@ -107,17 +110,11 @@ namespace CalmeMex.Desktop.Client
         }
 
         /// <summary>
-        /// The online monitor's retry opens this page from a pool thread; it is shown on the thread
-        /// that owns it, as Windows does for a window of another thread. Mono stacks no hidden
-        /// window, so the page takes its place in front (MainForm brings it there) once shown.
+        /// Mono stacks no hidden window, so the page takes its place in front (MainForm brings it
+        /// there) once shown.
         /// </summary>
         protected override void SetVisibleCore(bool value)
         {
-            if (IsHandleCreated && InvokeRequired)
-            {
-                BeginInvoke(new Action(() => SetVisibleCore(value)));
-                return;
-            }
             base.SetVisibleCore(value);
             if (value)
             {

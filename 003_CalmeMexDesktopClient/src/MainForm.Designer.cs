@@ -101,7 +101,7 @@ namespace CalmeMex.Desktop.Client
             office2013ColorTable1.SplitButtonBackgroundSelected = System.Drawing.Color.Empty;
             office2013ColorTable1.SystemButtonBackground = System.Drawing.Color.Empty;
             office2013ColorTable1.TabBackColor = System.Drawing.Color.White;
-            office2013ColorTable1.TabForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(2)))), ((int)(((byte)(34)))), ((int)(((byte)(34)))));
+            office2013ColorTable1.TabForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(2)))), ((int)(((byte)(34)))), ((int)(((byte)(34)))));
             office2013ColorTable1.TitleColor = System.Drawing.Color.Empty;
             office2013ColorTable1.ToolStripBackColor = System.Drawing.Color.White;
             office2013ColorTable1.ToolStripBorderColor = System.Drawing.Color.White;

@@ -52,6 +52,7 @@ namespace CalmeMex.Desktop.Client
         private ConnectionMonitor _monitor;
         private bool _closeCalledFromNotificationMenu;
         private BusyDialog _busyDialog;
+        private bool _trayLogonOpened;
 
         public MainForm()
         {
@@ -143,11 +144,12 @@ namespace CalmeMex.Desktop.Client
             }));
 
             // Login is retried only when a previous attempt failed and the connection has come
-            // back. It runs on the thread pool so the handler returns at once.
+            // back. It is posted to the UI thread, which owns the forms, so the handler returns at
+            // once.
             if (!loggedInToServer && online && loginAttempted)
             {
                 log.Info("Starting login process from online monitor event handler");
-                Task.Run(() => StartLoginProcessAsync());
+                BeginInvoke(new Action(() => StartLoginProcessAsync()));
             }
         }
 
@@ -227,11 +229,13 @@ namespace CalmeMex.Desktop.Client
                      WindowState = FormWindowState.Normal;
 
                      // A tray start that has already logged in opens the vault UI without fetching
-                     // again, because the data was loaded while hidden.
+                     // again, because the data was loaded while hidden; only the first restore does.
                      if (Settings.Default.StartupType == AppStartup.AutoLogonSystemTray
-                         && UserContext.LoginResult.Successful)
+                         && UserContext.LoginResult.Successful && !_trayLogonOpened)
                      {
-                         UserLoggedInSuccessfullyAsync(false).ConfigureAwait(false);
+                         _trayLogonOpened = true;
+                         UserLoggedInSuccessfullyAsync(false).ContinueWith(task => log.Error("Opening the vault after a tray logon failed", task.Exception),
+                             TaskContinuationOptions.OnlyOnFaulted);
                      }
                  }
                  else
@@ -253,7 +257,7 @@ namespace CalmeMex.Desktop.Client
             if (Settings.Default.StartupType == AppStartup.AutoLogonSystemTray ||
                 Settings.Default.StartupType == AppStartup.AutoLogonNormal)
             {
-                await DoAutoLoginAsync().ConfigureAwait(false);
+                await DoAutoLoginAsync();
             }
             else
             {
@@ -281,7 +285,10 @@ namespace CalmeMex.Desktop.Client
                 BookmarkService = new BookmarkService(UserContext, Settings.Default.BookmarkProviderType,
                     Settings.Default.ReadOnlyIfCacheLoad);
                 // A missing provider ends the application here.
-                ValidateBookmarkService();
+                if (!ValidateBookmarkService())
+                {
+                    return;
+                }
 
                 await LoginUserBehindSplashScreenAsync();
                 Application.DoEvents();
@@ -491,8 +498,8 @@ namespace CalmeMex.Desktop.Client
         private void MainForm_FormClosing(object sender, FormClosingEventArgs e)
         {
             // The window close button never exits the application. It minimises to the tray unless
-            // the exit menu item set the flag first.
-            e.Cancel = TryCloseFormShouldCancel();
+            // the exit menu item set the flag first, or the application is ending.
+            e.Cancel = e.CloseReason != CloseReason.ApplicationExitCall && TryCloseFormShouldCancel();
             if (e.Cancel)
             {
                 return;
@@ -697,7 +704,7 @@ namespace CalmeMex.Desktop.Client
 
         #region Data Cache / Data Access Methods
 
-        public void ValidateBookmarkService()
+        public bool ValidateBookmarkService()
         {
             if (!BookmarkService.HasProvider)
             {
@@ -707,7 +714,9 @@ namespace CalmeMex.Desktop.Client
                 MessageBox.Show(this, txt, caption, MessageBoxButtons.OK, MessageBoxIcon.Error);
                 log.Fatal(txt);
                 Application.Exit();
+                return false;
             }
+            return true;
         }
 
 
@@ -734,11 +743,14 @@ namespace CalmeMex.Desktop.Client
             _busyDialog.ShowAndCentreOnApplication();
 
             // The continuation runs on the thread pool. Only BeginInvoke touches the dialog and
-            // status bar. The script dictionary is rebuilt whether or not the save succeeded.
+            // status bar. The script dictionary is rebuilt whether or not the save succeeded, and a
+            // faulted save is reported as a failed one.
             Task.Run(() => BookmarkService.SaveBookmarkDataAsync()).ContinueWith(responseTask =>
             {
                 RefreshWebScriptDictionary();
-                var response = responseTask.Result;
+                var response = responseTask.IsFaulted
+                    ? new ApiBaseResponse { Successful = false, Result = responseTask.Exception.GetBaseException().Message }
+                    : responseTask.Result;
                 if (!response.Successful)
                 {
                     const string caption = "Error Saving Data";
@@ -775,7 +787,9 @@ namespace CalmeMex.Desktop.Client
             Task.Run(() => BookmarkService.DeleteTemplateAsync(template)).ContinueWith(responseTask =>
             {
                 RefreshWebScriptDictionary();
-                var response = responseTask.Result;
+                var response = responseTask.IsFaulted
+                    ? new ApiBaseResponse { Successful = false, Result = responseTask.Exception.GetBaseException().Message }
+                    : responseTask.Result;
                 if (!response.Successful)
                 {
                     const string caption = "Error Saving Data";
@@ -1130,6 +1144,7 @@ namespace CalmeMex.Desktop.Client
             // The references are cleared so the next Open call builds fresh forms.
             SystemListener.AdminForm = null;
             _loginForm = null;
+            _startupErrorForm = null;
             SystemListener.VaultForm = null;
         }
         

@@ -217,9 +217,9 @@ namespace CalmeMex.Desktop.Client
 			if (bookmark.ApplicationTemplate.TemplateTypeId == 103)
 			{
 				// The audit call is not awaited; the dialog opens straight away.
-				var task = Task.Run(() => _mainForm.BookmarkService.AuditBookmarkAction(_currentBookmark, AuditAction.Launched));
+				var task = Task.Run(() => _mainForm.BookmarkService.AuditBookmarkAction(bookmark, AuditAction.Launched));
 
-				using (var frm = new DesktopBookmarkDialog(_currentBookmark, _mainForm, true))
+				using (var frm = new DesktopBookmarkDialog(bookmark, _mainForm, true))
 				{
 					frm.ShowDialog(this);
 				}
@@ -380,7 +380,7 @@ namespace CalmeMex.Desktop.Client
 					RegexOptions.IgnoreCase))
 				{
 					// Only prevent rerun of the same script it may run as a child and generate interesting results
-					if (bmApp.Bookmark.IsRunning)
+					if (bookmarkedApp.Bookmark.IsRunning)
 					{
 						log.InfoFormat("Found ChildAction with caption '{0}' but ignoring as it is already running a script", windowCaption);
 						// Returns from the whole loop, so no later child action is tried for this
@@ -647,6 +647,11 @@ namespace CalmeMex.Desktop.Client
 			// happen even if the delete fails.
 			Task.Run(() => _mainForm.BookmarkService.DeleteBookmarkAsync(bookmark)).ContinueWith((task) =>
 			{
+				if (task.IsFaulted)
+				{
+					var prompt = "The login was not deleted.  The error was:\r\n\r\n" + task.Exception.GetBaseException().Message;
+					BeginInvoke(new MethodInvoker(() => MessageBox.Show(this, prompt, "Error Deleting Login", MessageBoxButtons.OK, MessageBoxIcon.Error)));
+				}
 				BookmarksRefreshed();
 			}).ContinueWith((task) =>
 			{

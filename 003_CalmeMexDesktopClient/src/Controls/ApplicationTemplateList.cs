@@ -120,11 +120,13 @@ namespace CalmeMex.Desktop.Client.Controls
 
         public void AddTemplate( DesktopApplicationTemplate template)
         {
-            // Membership uses Equals. The row is appended at the end, outside the name order that
-            // AddTemplates applies.
+            // Membership uses Equals, and a template already listed is not shown again. The row is
+            // appended at the end, outside the name order that AddTemplates applies.
             if (!Templates.Contains(template))
+            {
                 Templates.Add(template);
-            DisplayTemplate(template);
+                DisplayTemplate(template);
+            }
         }
 
         public void RemoveTemplate(DesktopApplicationTemplate template)

@@ -84,15 +84,17 @@ namespace CalmeMex.Desktop.Client.Controls
 
 		private void simpleButtonRequestNew_Click(object sender, EventArgs e)
 		{
-			var form = new Workflow.NewTemplateRequest(_mainForm, this._existingTemplates);
-			var result = form.ShowDialog(this);
-			// A cancelled request that names an existing template counts as choosing that template
-			// and closes with OK; any other result keeps the picker open.
-			if (result == DialogResult.Cancel && form.ExtantTemplate != null)
+			using (var form = new Workflow.NewTemplateRequest(_mainForm, this._existingTemplates))
 			{
-				this.SelectedTemplate = form.ExtantTemplate;
-				this.DialogResult = DialogResult.OK;
-				this.Close();
+				var result = form.ShowDialog(this);
+				// A cancelled request that names an existing template counts as choosing that
+				// template and closes with OK; any other result keeps the picker open.
+				if (result == DialogResult.Cancel && form.ExtantTemplate != null)
+				{
+					this.SelectedTemplate = form.ExtantTemplate;
+					this.DialogResult = DialogResult.OK;
+					this.Close();
+				}
 			}
 		}
 

@@ -220,6 +220,7 @@ namespace CalmeMex.Desktop.Client.Controls
         public event EventHandler<DesktopBookmark> BookmarkDelete;
 
         private readonly ToolTip _toolTip = new ToolTip();
+        private static readonly Font TileFont = new Font("Lato Heavy", 9);
         private static readonly object _clickCheckLockObj = new object();
 
         private DateTime _toolTipShownAt = DateTime.Now;
@@ -228,7 +229,11 @@ namespace CalmeMex.Desktop.Client.Controls
         private void BookmarkList_Load(object sender, EventArgs e)
         {
             // The loading label is brought to front last, so it covers the no-logins label until
-            // Bookmarks is assigned.
+            // Bookmarks is assigned; bookmarks assigned before the first Load have set both.
+            if (_bookmarks != null)
+            {
+                return;
+            }
             ShowNoLoginsMessage();
             ShowLoadingMessage();
         }
@@ -257,8 +262,7 @@ namespace CalmeMex.Desktop.Client.Controls
             item.UseItemStyleForSubItems = false;
             item.Image = ImageHelpers.IconImageFromBookmark(bm);
 
-            var myFont = new Font("Lato Heavy", 9);
-            item.Font = myFont;
+            item.Font = TileFont;
             item.ForeColor = Color.White;
             item.Tag = bm;
 
@@ -495,6 +499,10 @@ namespace CalmeMex.Desktop.Client.Controls
             if (disposing && components != null)
             {
                 components.Dispose();
+            }
+            if (disposing)
+            {
+                _toolTip.Dispose();
             }
             base.Dispose(disposing);
         }

@@ -64,11 +64,7 @@ namespace CalmeMex.Desktop.Client.Controls
         private void listBoxBookmarks_SelectedIndexChanged(object sender, EventArgs e)
         {
             _selectedIndex = listBoxBookmarks.SelectedIndex;
-            if (_selectedIndex > -1)
-            {
-                // Once enabled, the button stays enabled even if the selection is later cleared.
-                buttonUseBookmark.Enabled = true;
-            }
+            buttonUseBookmark.Enabled = _selectedIndex > -1;
         }
 
         private void buttonUseBookmark_Click(object sender, EventArgs e)

@@ -81,13 +81,14 @@ namespace CalmeMex.Desktop.Client.Controls
 				this._allowClose = false;
 				return;
 			}
-			// Reset so a later Save with a template can close the dialog.
 			this._allowClose = true;
 		}
 
 		private void DesktopBookmarkDialog_FormClosing(object sender, FormClosingEventArgs e)
 		{
 			e.Cancel = !_allowClose;
+			// Only the close that this Save started is stopped; Cancel still closes afterwards.
+			_allowClose = true;
 		}
 
 		protected override void Dispose(bool disposing)

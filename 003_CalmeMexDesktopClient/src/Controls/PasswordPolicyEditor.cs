@@ -36,6 +36,10 @@ namespace CalmeMex.Desktop.Client.Controls
             // changes made in code also raise DataModified.
             set
             {
+                if (_passwordPolicy != null)
+                {
+                    _passwordPolicy.PropertyChanged -= _passwordPolicy_PropertyChanged;
+                }
                 _passwordPolicy = value;
                 if (_passwordPolicy != null)
                 {
