@@ -52,7 +52,6 @@ namespace CalmeMex.Desktop.Client
         private ConnectionMonitor _monitor;
         private bool _closeCalledFromNotificationMenu;
         private BusyDialog _busyDialog;
-        private bool _trayLogonOpened;
 
         public MainForm()
         {
@@ -229,11 +228,10 @@ namespace CalmeMex.Desktop.Client
                      WindowState = FormWindowState.Normal;
 
                      // A tray start that has already logged in opens the vault UI without fetching
-                     // again, because the data was loaded while hidden; only the first restore does.
+                     // again, because the data was loaded while hidden; a UI already open stays.
                      if (Settings.Default.StartupType == AppStartup.AutoLogonSystemTray
-                         && UserContext.LoginResult.Successful && !_trayLogonOpened)
+                         && UserContext.LoginResult.Successful && SystemListener.VaultForm == null)
                      {
-                         _trayLogonOpened = true;
                          UserLoggedInSuccessfullyAsync(false).ContinueWith(task => log.Error("Opening the vault after a tray logon failed", task.Exception),
                              TaskContinuationOptions.OnlyOnFaulted);
                      }

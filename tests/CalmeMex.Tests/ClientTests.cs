@@ -1,4 +1,6 @@
 using System.Linq;
+using System.Reflection;
+using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client;
@@ -147,6 +149,41 @@ namespace CalmeMex.Tests
                     Assert.Equal("That is not your pass phrase.", refusal);
                     Assert.Equal(DialogResult.OK, result);
                     Assert.False(Settings.Default.AppIsLocked);
+                }
+            }
+        }
+
+        [Fact]
+        public void ATrayLogonAsksForAKeptLockOnTheUiThreadAndARestoreShowsTheVaultAsLoaded()
+        {
+            using (var server = new ServerFixture())
+            {
+                server.TrustDomainAccountOfAlice(data => data["Workgroups"][0]["AutoLaunchDesktopApps"] = true);
+                using (var client = new ClientFixture(server))
+                {
+                    Settings.Default.StartupType = AppStartup.AutoLogonSystemTray;
+                    Settings.Default.AppIsLocked = true;
+                    Thread unlockedOn = null;
+                    // The Sales workgroup starts its two programs at logon.
+                    client.Answer("OK");
+                    client.Answer("OK");
+                    client.WhenShown<UnlockDtc>(dialog =>
+                    {
+                        unlockedOn = Thread.CurrentThread;
+                        dialog.DialogResult = DialogResult.OK;
+                    });
+                    client.Start();
+                    TestPrograms.WaitFor(() => client.Answered, answered => answered);
+
+                    typeof(MainForm).GetMethod("notifyIcon1_MouseClick", BindingFlags.NonPublic | BindingFlags.Instance)
+                        .Invoke(client.Main, new object[] { null, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0) });
+                    var list = client.Vault();
+                    TestPrograms.WaitFor(() => Application.OpenForms.Cast<Form>().Any(f => f.Modal), modal => modal, 2000);
+
+                    Assert.Same(Thread.CurrentThread, unlockedOn);
+                    Assert.False(Settings.Default.AppIsLocked);
+                    Assert.DoesNotContain(Application.OpenForms.Cast<Form>(), f => f.Modal);
+                    Assert.False(ClientFixture.Find<Label>(list, "labelLoading").Visible);
                 }
             }
         }

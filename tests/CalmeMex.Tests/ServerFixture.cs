@@ -8,6 +8,7 @@ using CalmeMex.Desktop.Service;
 using CalmeMex.Desktop.Service.ServiceProvider;
 using CalmeMex.Model.Common;
 using CalmeMex.Model.Common.Enumerations;
+using Newtonsoft.Json.Linq;
 
 namespace CalmeMex.Tests
 {
@@ -73,8 +74,26 @@ namespace CalmeMex.Tests
             return service;
         }
 
+        /// <summary>
+        /// Makes the operating system user the seed's alice as a domain account, through the
+        /// Active Directory stand-in's directory file, with further edits of the stored data.
+        /// </summary>
+        public void TrustDomainAccountOfAlice(Action<JObject> edit = null)
+        {
+            var directory = Path.Combine(Folder, "directory.xml");
+            File.WriteAllText(directory, $"<directory domain='CALMEMEX' server='dc1'><user samAccountName='{Environment.UserName}' displayName='Alice Smith' /></directory>");
+            Environment.SetEnvironmentVariable("CALMEMEX_AD_DIRECTORY", directory);
+            var data = JObject.Parse(File.ReadAllText(DataFile));
+            data["Users"][1]["AdAccount"] = @"CALMEMEX\" + Environment.UserName;
+            edit?.Invoke(data);
+            File.WriteAllText(DataFile, data.ToString());
+            Stop();
+            Start();
+        }
+
         public void Dispose()
         {
+            Environment.SetEnvironmentVariable("CALMEMEX_AD_DIRECTORY", null);
             Stop();
             Directory.Delete(Folder, true);
         }

@@ -378,46 +378,31 @@ namespace CalmeMex.Tests
         [Fact]
         public void UserSettingsAreKeptForTheNextStart()
         {
-            var directory = Path.GetTempFileName();
-            File.WriteAllText(directory, $"<directory domain='CALMEMEX' server='dc1'><user samAccountName='{Environment.UserName}' displayName='Alice Smith' /></directory>");
-            Environment.SetEnvironmentVariable("CALMEMEX_AD_DIRECTORY", directory);
-            try
+            using (var server = new ServerFixture())
             {
-                using (var server = new ServerFixture())
+                server.TrustDomainAccountOfAlice();
+                using (var client = new ClientFixture(server))
                 {
-                    var data = JObject.Parse(File.ReadAllText(server.DataFile));
-                    data["Users"][1]["AdAccount"] = @"CALMEMEX\" + Environment.UserName;
-                    File.WriteAllText(server.DataFile, data.ToString());
-                    server.Stop();
-                    server.Start();
-                    using (var client = new ClientFixture(server))
+                    client.Start();
+                    client.LogOn("alice", "alice-pass-2026");
+                    client.Vault();
+                    client.WhenShown<UserSettings>(settings =>
                     {
-                        client.Start();
-                        client.LogOn("alice", "alice-pass-2026");
-                        client.Vault();
-                        client.WhenShown<UserSettings>(settings =>
-                        {
-                            ClientFixture.Find<ComboBox>(settings, "comboBoxStartup").SelectedItem = AppStartup.AutoLogonNormal;
-                            ClientFixture.Find<ComboBox>(settings, "comboBoxView").SelectedItem = ViewSize.Icons;
-                            ClientFixture.Find<Button>(settings, "buttonOk").PerformClick();
-                        });
-                        ClientFixture.Field<ToolStripItem>(SystemListener.VaultForm, "toolStripButtonSettings").PerformClick();
-                        Assert.True(client.Answered);
-                    }
-                    using (var restarted = new ClientFixture(server, restart: true))
-                    {
-                        restarted.Start();
-                        var list = restarted.Vault();
-
-                        Assert.Equal("Alice Smith", restarted.Main.UserContext.LoginResult.User.Name);
-                        Assert.Equal(BetterListViewView.SmallIcon, list.View);
-                    }
+                        ClientFixture.Find<ComboBox>(settings, "comboBoxStartup").SelectedItem = AppStartup.AutoLogonNormal;
+                        ClientFixture.Find<ComboBox>(settings, "comboBoxView").SelectedItem = ViewSize.Icons;
+                        ClientFixture.Find<Button>(settings, "buttonOk").PerformClick();
+                    });
+                    ClientFixture.Field<ToolStripItem>(SystemListener.VaultForm, "toolStripButtonSettings").PerformClick();
+                    Assert.True(client.Answered);
                 }
-            }
-            finally
-            {
-                Environment.SetEnvironmentVariable("CALMEMEX_AD_DIRECTORY", null);
-                File.Delete(directory);
+                using (var restarted = new ClientFixture(server, restart: true))
+                {
+                    restarted.Start();
+                    var list = restarted.Vault();
+
+                    Assert.Equal("Alice Smith", restarted.Main.UserContext.LoginResult.User.Name);
+                    Assert.Equal(BetterListViewView.SmallIcon, list.View);
+                }
             }
         }
     }
