@@ -172,6 +172,8 @@ namespace CalmeMex.Tests
 
         public void Dispose()
         {
+            // A test may have made touching a form from another thread fail, as on Windows.
+            Control.CheckForIllegalCrossThreadCalls = false;
             _timer.Dispose();
             if (Main != null)
             {

@@ -1,11 +1,14 @@
+using System;
 using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using CalmeMex.Desktop.Client;
+using CalmeMex.Desktop.Client.Controls;
 using CalmeMex.Desktop.Client.Handlers;
 using CalmeMex.Desktop.Client.Properties;
+using CalmeMex.Desktop.Client.Support;
 using CalmeMex.Desktop.Service.ServiceProvider;
 using CalmeMex.Model.Common;
 using CalmeMex.Model.Common.Enumerations;
@@ -175,15 +178,32 @@ namespace CalmeMex.Tests
                     client.Start();
                     TestPrograms.WaitFor(() => client.Answered, answered => answered);
 
-                    typeof(MainForm).GetMethod("notifyIcon1_MouseClick", BindingFlags.NonPublic | BindingFlags.Instance)
-                        .Invoke(client.Main, new object[] { null, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0) });
+                    Assert.True(client.Answered);
+                    // Starting the program again brings the running one to the front, twice, and
+                    // starts no program of the workgroup again.
+                    client.Answer("OK", string.Empty);
+                    var show = Message.Create(client.Main.Handle, ClientFixture.Field<SingleAppRunHelper>(client.Main, "_singleAppRunHelper").WM_SHOW_THIS_APP, IntPtr.Zero, IntPtr.Zero);
+                    for (var i = 0; i < 2; i++)
+                    {
+                        typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(client.Main, new object[] { show });
+                        TestPrograms.WaitFor(() => client.Answered, answered => answered, 1000);
+                    }
                     var list = client.Vault();
-                    TestPrograms.WaitFor(() => Application.OpenForms.Cast<Form>().Any(f => f.Modal), modal => modal, 2000);
 
+                    Assert.False(client.Answered);
                     Assert.Same(Thread.CurrentThread, unlockedOn);
                     Assert.False(Settings.Default.AppIsLocked);
-                    Assert.DoesNotContain(Application.OpenForms.Cast<Form>(), f => f.Modal);
-                    Assert.False(ClientFixture.Find<Label>(list, "labelLoading").Visible);
+                    // Logins that reach a list made but not yet shown, as in a vault opened while
+                    // the main window is hidden, are not covered by its loading message.
+                    using (var form = new Form())
+                    {
+                        var early = new BookmarkList { MainForm = client.Main };
+                        form.Controls.Add(early);
+                        Assert.NotEqual(IntPtr.Zero, form.Handle);
+                        early.Bookmarks = list.Bookmarks;
+                        form.Show();
+                        Assert.False(ClientFixture.Find<Label>(early, "labelLoading").Visible);
+                    }
                 }
             }
         }
@@ -247,7 +267,9 @@ namespace CalmeMex.Tests
                     var add = ClientFixture.Field<ToolStripItem>(SystemListener.VaultForm, "toolStripButtonAddBookmark");
                     Assert.False(add.Enabled);
 
-                    // Back online, the monitor opens the login page again, in front of the vault.
+                    // Back online, the monitor opens the login page again, in front of the vault,
+                    // from the thread that owns the windows.
+                    Control.CheckForIllegalCrossThreadCalls = true;
                     server.Start();
                     offline.LogOn("alice", "alice-pass-2026");
                     Assert.True(TestPrograms.WaitFor(() => add.Enabled, enabled => enabled));

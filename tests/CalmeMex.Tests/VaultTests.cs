@@ -179,7 +179,8 @@ namespace CalmeMex.Tests
             using (var client = new ClientFixture())
             {
                 var list = LogOn(client, "alice");
-                var entry = Select(list, "Office Safe Combination");
+                Select(list, "Login App");
+                var entry = list.Bookmarks.Single(b => b.Title == "Office Safe Combination");
                 string title = null;
                 bool? saveShown = null, passwordReadOnly = null;
                 client.WhenShown<DesktopBookmarkDialog>(dialog =>
@@ -307,6 +308,7 @@ namespace CalmeMex.Tests
 
                 add.PerformClick();
                 ClientFixture.Find<Button>(Editor(admin), "buttonCancel").PerformClick();
+                ClientFixture.Field<ApplicationTemplateList>(admin, "applicationTemplateNavigator").AddTemplate(client.Main.AllTemplates.First());
                 Assert.Equal(7, Shown(admin).Count());
             }
         }
@@ -344,13 +346,21 @@ namespace CalmeMex.Tests
             using (var client = new ClientFixture())
             {
                 var admin = OpenAdministration(client);
-                Open(admin, "applicationTemplateNavigator", client.Main.AllTemplates.Single(t => t.ApplicationName == "Timesheets"));
+                var templates = client.Main.AllTemplates;
+                Open(admin, "applicationTemplateNavigator", templates.Single(t => t.ApplicationName == "Timesheets"));
+                ClientFixture.Find<TextBox>(Editor(admin), "textBoxName").Text = "Timesheets 2";
+                // A click on another template selects it first; the changes are kept.
+                var loginApp = templates.Single(t => t.ApplicationName == "Login App");
+                ClientFixture.Field<ApplicationTemplateList>(admin, "applicationTemplateNavigator").SelectedTemplate = loginApp;
+                client.Answer("No");
+                Open(admin, "applicationTemplateNavigator", loginApp);
                 client.Answer("Yes");
                 ClientFixture.Find<Button>(Editor(admin), "buttonDelete").PerformClick();
 
                 TestPrograms.WaitFor(() => Stored(client.Server), data => !data.Contains("Timesheets"));
                 Assert.DoesNotContain("Timesheets", Stored(client.Server));
                 Assert.DoesNotContain("Timesheets", Shown(admin));
+                Assert.Contains("Login App", Shown(admin));
             }
         }
 
