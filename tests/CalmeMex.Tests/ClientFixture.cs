@@ -182,8 +182,10 @@ namespace CalmeMex.Tests
                     SystemListener.StopListeningToEvents();
                 }
                 // As closing the window does; a monitor left running would read the settings
-                // while the next test resets them.
+                // while the next test resets them, and an icon left in the tray (Mono does not
+                // dispose it with the form) would close its balloon from the finalizer.
                 Field<ConnectionMonitor>(Main, "_monitor")?.Stop();
+                Main.NotifyIcon.Visible = false;
                 Main.Dispose();
                 BhoSignalrServer.StopServer();
             }

@@ -357,7 +357,7 @@ namespace CalmeMex.Tests
                 client.Answer("Yes");
                 ClientFixture.Find<Button>(Editor(admin), "buttonDelete").PerformClick();
 
-                TestPrograms.WaitFor(() => Stored(client.Server), data => !data.Contains("Timesheets"));
+                TestPrograms.WaitFor(() => Shown(admin), shown => !shown.Contains("Timesheets"));
                 Assert.DoesNotContain("Timesheets", Stored(client.Server));
                 Assert.DoesNotContain("Timesheets", Shown(admin));
                 Assert.Contains("Login App", Shown(admin));
