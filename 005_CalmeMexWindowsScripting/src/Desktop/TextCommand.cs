@@ -23,7 +23,7 @@ namespace CalmeMex.Windows.Scripting.Desktop
 
             if (this.HasWait)
             {
-                var waitNumberValue = Regex.Match(waitCommand,@"\{wait( *)([0-9]*)(\})",RegexOptions.IgnoreCase).Groups[2]?.Value;
+                var waitNumberValue = Regex.Match(waitCommand,@"\{wait( *)([0-9]*)(\})",RegexOptions.IgnoreCase).Groups[2].Value;
                 var parsed = int.TryParse(waitNumberValue, out int number);
                 // "{Wait}" with no number, or a number too large for an int, falls back to 200 ms.
                 this.WaitPeriodMs = parsed ? number : 200;
