@@ -2,7 +2,6 @@ using System;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Microsoft.Win32;
-using CalmeMex.Windows.Scripting;
 using CalmeMex.Windows.Scripting.Web;
 
 namespace CalmeMex.Desktop.BHO
@@ -163,7 +162,7 @@ namespace CalmeMex.Desktop.BHO
             try
             {
                 var scriptToRun = new DtcWebScript();
-                ((DtcScript)scriptToRun).Parse(script);
+                scriptToRun.Parse(script);
                 var runner = new DtcScriptRunner(_webBrowser, _document, scriptToRun);
                 runner.Run();
                 switch (runner.Status)
@@ -242,12 +241,12 @@ namespace CalmeMex.Desktop.BHO
             var punk = Marshal.GetIUnknownForObject(_webBrowser);
             // The HRESULT from QueryInterface goes straight back to the caller, as IObjectWithSite
             // requires.
-            var intPtr = Marshal.QueryInterface(punk, ref guid, out ppvSite);
+            var hresult = Marshal.QueryInterface(punk, ref guid, out ppvSite);
             // QueryInterface takes its own reference, so the temporary IUnknown is released here
             // to keep the count balanced.
             Marshal.Release(punk);
 
-            return intPtr;
+            return hresult;
         }
 
         // ReSharper disable once UnusedMember.Local

@@ -4,7 +4,6 @@ using mshtml;
 using CalmeMex.Windows.Scripting;
 using CalmeMex.Windows.Scripting.Web;
 using SHDocVw;
-using IWebBrowser2 = SHDocVw.IWebBrowser2;
 
 namespace CalmeMex.Desktop.BHO
 {

@@ -21,33 +21,31 @@ namespace CalmeMex.Desktop.BHO
         /// <param name="typeAndValue">mix of type and value of input that is seperated by "|" as where the first item describes its type and the second its value</param>
         public static IEnumerable<IHTMLElement> getInputsByTypeAndValue(this HTMLDocument doc, string typeAndValue)
         {
-            string[] input_attributes = {};
-            var input_list = doc.getElementsByTagName("input");
+            string[] inputAttributes;
+            var inputs = doc.getElementsByTagName("input");
             var elements = new List<IHTMLElement>();            
             if (typeAndValue.Contains("|"))
             {
                 // Empty pieces are removed, so "|value" becomes one piece and is treated as a type
                 // alone.
-                input_attributes = typeAndValue.Split(new [] {'|'}, System.StringSplitOptions.RemoveEmptyEntries);
+                inputAttributes = typeAndValue.Split(new [] {'|'}, System.StringSplitOptions.RemoveEmptyEntries);
             }
             else
             {
-                input_attributes = new string[]{typeAndValue};
+                inputAttributes = new string[]{typeAndValue};
             }
 
             // An input with no type or value attribute simply does not match; any other failure
             // here gives an empty list and not an exception.
-            if (input_attributes.Length == 2)
+            if (inputAttributes.Length == 2)
             {
                 try
                 {
-                var anonymousAdd = input_list.Cast<object>()
-                                             .Where(elementTag => Equals(((IHTMLElement) elementTag).getAttribute("type"),
-                                                                         input_attributes[0])
-                            && Equals(((IHTMLElement) elementTag).getAttribute("value"),
-                                      input_attributes[1]));
+                var matchingInputs = inputs.Cast<IHTMLElement>()
+                                           .Where(input => Equals(input.getAttribute("type"), inputAttributes[0])
+                                                        && Equals(input.getAttribute("value"), inputAttributes[1]));
 
-                elements.AddRange(anonymousAdd.Cast<IHTMLElement>());
+                elements.AddRange(matchingInputs);
                 
                 }catch
                 {
@@ -58,12 +56,11 @@ namespace CalmeMex.Desktop.BHO
             {
                 // When the string is not exactly "type|value", only its first piece is used, and
                 // it is compared with the type attribute alone.
-                foreach (var elementTag in input_list)
+                foreach (IHTMLElement input in inputs)
                 {
-                    var elementAttribute = ((IHTMLElement) elementTag).getAttribute("type");
-                    if (Equals(elementAttribute, input_attributes[0]))
+                    if (Equals(input.getAttribute("type"), inputAttributes[0]))
                     {
-                        elements.Add((IHTMLElement)elementTag);
+                        elements.Add(input);
                     }
                 }
             }
