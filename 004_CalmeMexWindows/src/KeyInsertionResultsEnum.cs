@@ -1,6 +1,3 @@
-using System.Windows.Forms;
-using SHDocVw;
-
 namespace CalmeMex.Windows
 {
     /// <summary>

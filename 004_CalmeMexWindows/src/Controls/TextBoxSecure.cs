@@ -82,7 +82,7 @@ namespace CalmeMex.Windows.Controls
         /// Toggles masking; the eye image is set from the new state, so it always reflects whether
         /// text is currently hidden.
         /// </summary>
-        private void buttonEditChildButtonShowKey_Click(object sender, EventArgs e)
+        private void buttonEditChildButtonShowText_Click(object sender, EventArgs e)
         {
             TextBox.UseSystemPasswordChar = !TextBox.UseSystemPasswordChar;
             if (!TextBox.UseSystemPasswordChar)
@@ -119,7 +119,7 @@ namespace CalmeMex.Windows.Controls
             this.ButtonEditChildShowText.Name = "buttonEditChildButtonShowText";
             this.ButtonEditChildShowText.PreferredWidth = 36;
             this.ButtonEditChildShowText.TabIndex = 1;
-            this.ButtonEditChildShowText.Click += new EventHandler(buttonEditChildButtonShowKey_Click);
+            this.ButtonEditChildShowText.Click += new EventHandler(buttonEditChildButtonShowText_Click);
         }
 
 
@@ -128,23 +128,23 @@ namespace CalmeMex.Windows.Controls
         /// <summary>
         /// Raised on every click, including when starting or closing the keyboard failed.
         /// </summary>
-        public EventHandler ShowOksButtonClick;
+        public EventHandler ShowOskButtonClick;
         /// <summary>
         /// Tracks only keyboards started from this control; one opened elsewhere is not seen here,
         /// so the first click still tries to start one.
         /// </summary>
-        bool _oksVisible = false;
+        bool _oskVisible = false;
 
-        private void buttonEditChildButtonShowOks_Click(object sender, EventArgs e)
+        private void buttonEditChildButtonShowOsk_Click(object sender, EventArgs e)
         {
-            if (!_oksVisible)
+            if (!_oskVisible)
             {
                 // A failure to start leaves the flag false, so the next click tries to start again
                 // rather than to close.
                 try
                 {
                     KeyboardHelper.StartOSK();
-                    _oksVisible = true;
+                    _oskVisible = true;
 
                 }
                 catch
@@ -159,15 +159,14 @@ namespace CalmeMex.Windows.Controls
                 try
                 {
                     // Ends every process with this name, not just the one started here.
-                    Process[] localByName = Process.GetProcessesByName("Osk");
-                    foreach (var element in localByName)
+                    foreach (var process in Process.GetProcessesByName("Osk"))
                     {
-                        element.Kill();
+                        process.Kill();
                     }
 
                     // Reached only if every kill succeeded; on any exception the flag stays true
                     // and the next click retries the close.
-                    _oksVisible = false;
+                    _oskVisible = false;
                 }
                 catch
                 {
@@ -175,11 +174,11 @@ namespace CalmeMex.Windows.Controls
                 }
             }
 
-            if (ShowOksButtonClick != null)
-                ShowOksButtonClick(sender, e);
+            if (ShowOskButtonClick != null)
+                ShowOskButtonClick(sender, e);
         }
 
-        private void CreateShowOksButton()
+        private void CreateShowOskButton()
         {
             ButtonEditChildShowOsk = new ButtonEditChildButton();
             this.ButtonEditChildShowOsk.BackColor = System.Drawing.Color.FromArgb(22, 165, 220);
@@ -194,7 +193,7 @@ namespace CalmeMex.Windows.Controls
             this.ButtonEditChildShowOsk.Name = "buttonEditChildShowOks";
             this.ButtonEditChildShowOsk.PreferredWidth = 36;
             this.ButtonEditChildShowOsk.TabIndex = 1;
-            this.ButtonEditChildShowOsk.Click += new EventHandler(buttonEditChildButtonShowOks_Click);
+            this.ButtonEditChildShowOsk.Click += new EventHandler(buttonEditChildButtonShowOsk_Click);
         }
 
         public ButtonEditChildButton ButtonEditChildAutoType { get; set; }
@@ -242,7 +241,7 @@ namespace CalmeMex.Windows.Controls
             //
 
             this.CreateShowAutoTypeButton();
-            this.CreateShowOksButton();
+            this.CreateShowOskButton();
             this.CreateShowTextButton();
 
             this.Buttons.Add(this.ButtonEditChildShowText);
