@@ -26,10 +26,10 @@ Friend NotInheritable Class DataSources
   ''' Every branch assigns all three ByRef outputs. An unknown type throws before any of them is
   ''' set.
   ''' </summary>
-  Public Shared Sub GetDataSource(dataSourceType__1 As DataSourceType, ByRef dataSource As Object, ByRef displayMember As String, _
+  Public Shared Sub GetDataSource(sourceType As DataSourceType, ByRef dataSource As Object, ByRef displayMember As String, _
     ByRef customColumns() As CustomColumnInfo)
 
-    Select Case dataSourceType__1
+    Select Case sourceType
       Case DataSourceType.ArrayString
         GetDataSourceArrayString(dataSource, displayMember, customColumns)
       Case DataSourceType.ListPerson
@@ -39,7 +39,7 @@ Friend NotInheritable Class DataSources
       Case DataSourceType.DataView
         GetDataSourceDataView(dataSource, displayMember, customColumns)
       Case Else
-        Throw New ApplicationException(String.Format("Unknown bound object type: '{0}'.", dataSourceType__1))
+        Throw New ApplicationException(String.Format("Unknown bound object type: '{0}'.", sourceType))
     End Select
   End Sub
 
@@ -104,39 +104,39 @@ Friend NotInheritable Class DataSources
 
   Private Shared Sub GetDataSourceDataView(ByRef dataSource As Object, ByRef displayMember As String, ByRef customColumns() As CustomColumnInfo)
     ' Rows.Add takes values in column order: Code, Name, AspectRatio, PercentUsers.
-    Dim dataTable__2 As DataTable = New DataTable()
-    dataTable__2.Columns.Add("Code", GetType(String))
-    dataTable__2.Columns.Add("Name", GetType(String))
-    dataTable__2.Columns.Add("AspectRatio", GetType(AspectRatio))
-    dataTable__2.Columns.Add("PercentUsers", GetType(Single))
+    Dim table As DataTable = New DataTable()
+    table.Columns.Add("Code", GetType(String))
+    table.Columns.Add("Name", GetType(String))
+    table.Columns.Add("AspectRatio", GetType(AspectRatio))
+    table.Columns.Add("PercentUsers", GetType(Single))
 
-    dataTable__2.Rows.Add("XGA", "eXtended Graphics Array", AspectRatio.Ratio4_3, 5.64F)
-    dataTable__2.Rows.Add("XGA+", "eXtended Graphics Array Plus", AspectRatio.Ratio4_3, 1.1F)
-    dataTable__2.Rows.Add("WXGA", "Widescreen eXtended Graphics Array", AspectRatio.Ratio5_3, 0.61F)
+    table.Rows.Add("XGA", "eXtended Graphics Array", AspectRatio.Ratio4_3, 5.64F)
+    table.Rows.Add("XGA+", "eXtended Graphics Array Plus", AspectRatio.Ratio4_3, 1.1F)
+    table.Rows.Add("WXGA", "Widescreen eXtended Graphics Array", AspectRatio.Ratio5_3, 0.61F)
     ' Code and Name repeat across rows, for example "WXGA" four times. Neither can serve as a
     ' unique key.
-    dataTable__2.Rows.Add("WXGA", "Widescreen eXtended Graphics Array", AspectRatio.Ratio8_5, 4.21F)
-    dataTable__2.Rows.Add("SXGA (UVGA)", "Super eXtended Graphics Array", AspectRatio.Ratio4_3, 1.02F)
-    dataTable__2.Rows.Add("SXGA", "Super eXtended Graphics Array", AspectRatio.Ratio5_4, 13.24F)
-    dataTable__2.Rows.Add("WXGA", "Wide XGA resolution", AspectRatio.Ratio16_9, 1.39F)
-    dataTable__2.Rows.Add("WXGA", "Wide XGA resolution", AspectRatio.Ratio16_9, 5.48F)
-    dataTable__2.Rows.Add("WSXGA", "Widescreen Super eXtended Graphics Array", AspectRatio.Ratio8_5, 9.31F)
-    dataTable__2.Rows.Add("HD+", "High Definition Plus", AspectRatio.Ratio16_9, 3.88F)
-    dataTable__2.Rows.Add("UXGA", "Ultra eXtended Graphics Array", AspectRatio.Ratio4_3, 0.95F)
-    dataTable__2.Rows.Add("WSXGA+", "Widescreen Super eXtended Graphics Array Plus", AspectRatio.Ratio8_5, 19.64F)
-    dataTable__2.Rows.Add("FullHDTV", "Full High Definition Television", AspectRatio.Ratio16_9, 21.14F)
-    dataTable__2.Rows.Add("WUXGA", "Widescreen Ultra eXtended Graphics Array", AspectRatio.Ratio8_5, 7.6F)
+    table.Rows.Add("WXGA", "Widescreen eXtended Graphics Array", AspectRatio.Ratio8_5, 4.21F)
+    table.Rows.Add("SXGA (UVGA)", "Super eXtended Graphics Array", AspectRatio.Ratio4_3, 1.02F)
+    table.Rows.Add("SXGA", "Super eXtended Graphics Array", AspectRatio.Ratio5_4, 13.24F)
+    table.Rows.Add("WXGA", "Wide XGA resolution", AspectRatio.Ratio16_9, 1.39F)
+    table.Rows.Add("WXGA", "Wide XGA resolution", AspectRatio.Ratio16_9, 5.48F)
+    table.Rows.Add("WSXGA", "Widescreen Super eXtended Graphics Array", AspectRatio.Ratio8_5, 9.31F)
+    table.Rows.Add("HD+", "High Definition Plus", AspectRatio.Ratio16_9, 3.88F)
+    table.Rows.Add("UXGA", "Ultra eXtended Graphics Array", AspectRatio.Ratio4_3, 0.95F)
+    table.Rows.Add("WSXGA+", "Widescreen Super eXtended Graphics Array Plus", AspectRatio.Ratio8_5, 19.64F)
+    table.Rows.Add("FullHDTV", "Full High Definition Television", AspectRatio.Ratio16_9, 21.14F)
+    table.Rows.Add("WUXGA", "Widescreen Ultra eXtended Graphics Array", AspectRatio.Ratio8_5, 7.6F)
 
     ' Add a control column
-    dataTable__2.Columns.Add("AspectRatioDisplay", GetType(String))
+    table.Columns.Add("AspectRatioDisplay", GetType(String))
     ' The column is added after the rows, so each existing row holds DBNull until this loop fills
     ' it. Ratio8_5, for example, becomes "8:5 (16:10)".
-    For Each row As DataRow In dataTable__2.Rows
+    For Each row As DataRow In table.Rows
       row("AspectRatioDisplay") = GetAspectRatioDisplayName(CType(row("AspectRatio"), AspectRatio))
     Next
 
     ' Create data view
-    dataSource = New DataView(dataTable__2)
+    dataSource = New DataView(table)
 
     ' Set display member
     displayMember = "Name"
@@ -155,8 +155,8 @@ Friend NotInheritable Class DataSources
   ''' Every AspectRatio used in the rows above needs a case here. Otherwise building the table
   ''' throws.
   ''' </summary>
-  Private Shared Function GetAspectRatioDisplayName(aspectRatio__1 As AspectRatio) As String
-    Select Case aspectRatio__1
+  Private Shared Function GetAspectRatioDisplayName(ratio As AspectRatio) As String
+    Select Case ratio
       Case AspectRatio.Ratio5_4
         Return "5:4"
       Case AspectRatio.Ratio4_3
@@ -168,7 +168,7 @@ Friend NotInheritable Class DataSources
       Case AspectRatio.Ratio16_9
         Return "16:9"
       Case Else
-        Throw New ApplicationException(String.Format("Unknown aspect ratio: '{0}'.", aspectRatio__1))
+        Throw New ApplicationException(String.Format("Unknown aspect ratio: '{0}'.", ratio))
     End Select
   End Function
 End Class

@@ -48,10 +48,10 @@ Friend NotInheritable Class Person
     Me.New(String.Empty, 20S, PersonGender.Male)
   End Sub
 
-  Public Sub New(name__1 As String, age__2 As Short, gender__3 As PersonGender)
-    Name = name__1
-    Age = age__2
-    Gender = gender__3
+  Public Sub New(name As String, age As Short, gender As PersonGender)
+    Me.Name = name
+    Me.Age = age
+    Me.Gender = gender
   End Sub
 
   ''' <summary>
