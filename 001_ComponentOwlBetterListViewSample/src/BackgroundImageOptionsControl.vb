@@ -56,31 +56,22 @@ Partial Friend NotInheritable Class BackgroundImageOptionsControl
             Select Case value
                 Case ContentAlignment.TopLeft
                     radioButtonAlignmentTopLeft.Checked = True
-                    Exit Select
                 Case ContentAlignment.TopCenter
                     radioButtonAlignmentTopCenter.Checked = True
-                    Exit Select
                 Case ContentAlignment.TopRight
                     radioButtonAlignmentTopRight.Checked = True
-                    Exit Select
                 Case ContentAlignment.MiddleLeft
                     radioButtonAlignmentMiddleLeft.Checked = True
-                    Exit Select
                 Case ContentAlignment.MiddleCenter
                     radioButtonAlignmentMiddleCenter.Checked = True
-                    Exit Select
                 Case ContentAlignment.MiddleRight
                     radioButtonAlignmentMiddleRight.Checked = True
-                    Exit Select
                 Case ContentAlignment.BottomLeft
                     radioButtonAlignmentBottomLeft.Checked = True
-                    Exit Select
                 Case ContentAlignment.BottomCenter
                     radioButtonAlignmentBottomCenter.Checked = True
-                    Exit Select
                 Case ContentAlignment.BottomRight
                     radioButtonAlignmentBottomRight.Checked = True
-                    Exit Select
             End Select
         End Set
     End Property
@@ -93,7 +84,7 @@ Partial Friend NotInheritable Class BackgroundImageOptionsControl
             ' The combo box index is used as the enum value. This holds only while the items come
             ' from Enum.GetNames in value order (None = 0 … Zoom = 4). An index of -1 with no
             ' selection would cast to an undefined layout.
-            Return CType(CInt(comboBoxLayout.SelectedIndex), ImageLayout)
+            Return CType(comboBoxLayout.SelectedIndex, ImageLayout)
         End Get
         Set(value As ImageLayout)
             ' Throws if the items are not filled yet, which is why the constructor adds them

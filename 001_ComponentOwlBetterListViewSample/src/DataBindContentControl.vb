@@ -53,8 +53,8 @@ Partial Friend NotInheritable Class DataBindContentControl
             Dim listViewItems As BetterListViewItem() = New BetterListViewItem(items.Length - 1) {}
             Me.listView.Items.CopyTo(listViewItems, 0)
 
-            Dim comparer As BetterListViewItemComparer = Me.listView.ItemComparer()
-            comparer.SetSortList(Me.listView.SortList(), Me.listView.Columns(), True)
+            Dim comparer As BetterListViewItemComparer = Me.listView.ItemComparer
+            comparer.SetSortList(Me.listView.SortList, Me.listView.Columns, True)
             ' The list view items are the sort keys and the array is sorted alongside them. After
             ' this call, the strings are in the same order as the sorted rows.
             Array.Sort(listViewItems, items, comparer)
@@ -69,7 +69,7 @@ Partial Friend NotInheritable Class DataBindContentControl
             If (dstype = DataSourceType.DataView) Then
                 view = CType(Me.listView.DataSource, DataView)
             Else
-                view = CType(Me.listView.DataSource, DataTable).DefaultView()
+                view = CType(Me.listView.DataSource, DataTable).DefaultView
             End If
 
             Dim sb As StringBuilder = New StringBuilder()
@@ -90,8 +90,8 @@ Partial Friend NotInheritable Class DataBindContentControl
             Me.listView.Items.CopyTo(listViewItems, 0)
             list.CopyTo(items, 0)
 
-            Dim comparer As BetterListViewItemComparer = Me.listView.ItemComparer()
-            comparer.SetSortList(Me.listView.SortList(), Me.listView.Columns(), True)
+            Dim comparer As BetterListViewItemComparer = Me.listView.ItemComparer
+            comparer.SetSortList(Me.listView.SortList, Me.listView.Columns, True)
             Array.Sort(listViewItems, items, comparer)
 
             ' Clearing and refilling keeps the same list instance that is already bound, rather
@@ -107,10 +107,10 @@ Partial Friend NotInheritable Class DataBindContentControl
     End Sub
 
     Private Sub BetterListViewOnAfterLabelEdit(ByVal sender As Object, ByVal eventArgs As BetterListViewLabelEditEventArgs)
-        Dim index As Integer = eventArgs.SubItem().Item().Index
+        Dim index As Integer = eventArgs.SubItem.Item.Index
 
         ' Only update columns that exist in both the list view and the grid.
-        For i As Integer = 0 To Math.Min(eventArgs.SubItem().Item().SubItems.Count, Me.dataGridView.ColumnCount) - 1
+        For i As Integer = 0 To Math.Min(eventArgs.SubItem.Item.SubItems.Count, Me.dataGridView.ColumnCount) - 1
             Me.dataGridView.UpdateCellValue(i, index)
         Next
     End Sub
@@ -123,12 +123,12 @@ Partial Friend NotInheritable Class DataBindContentControl
             Return
         End If
 
-        Dim convertTo As Type = CType(Me.listView.DataSource, DataView).Table().Columns(eventArgs.SubItem.Index()).DataType()
+        Dim convertTo As Type = CType(Me.listView.DataSource, DataView).Table.Columns(eventArgs.SubItem.Index).DataType
         Dim converter As TypeConverter = TypeDescriptor.GetConverter(convertTo)
         Try
             ' The converted value is ignored. This only tests whether the label can be parsed as
             ' the column's type, and a failure cancels the edit.
-            converter.ConvertFromString(eventArgs.Label())
+            converter.ConvertFromString(eventArgs.Label)
         Catch e As Exception
             MessageBox.Show("Provided value is not valid.", "Label Edit", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             eventArgs.CancelEdit = True
@@ -136,11 +136,11 @@ Partial Friend NotInheritable Class DataBindContentControl
     End Sub
 
     Private Sub BetterListViewOnColumnReordered(ByVal sender As Object, ByVal eventArgs As BetterListViewColumnReorderedEventArgs)
-        If Not Me.listView.DataBindColumns() Then
+        If Not Me.listView.DataBindColumns Then
             Return
         End If
 
-        MessageBox.Show((Convert.ToString("Cannot reorder bound columns.") & Environment.NewLine) + "Set 'Column binding mehtod' to 'Custom' for sorting.", "Column Reorder", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        MessageBox.Show("Cannot reorder bound columns." & Environment.NewLine & "Set 'Column binding mehtod' to 'Custom' for sorting.", "Column Reorder", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
     Private Sub BetterListViewOnSelectedItemsChanged(ByVal sender As Object, ByVal eventArgs As BetterListViewSelectedItemsChangedEventArgs)
@@ -170,7 +170,7 @@ Partial Friend NotInheritable Class DataBindContentControl
             If (dstype = DataSourceType.DataTable) Then
                 table = CType(Me.listView.DataSource, DataTable)
             Else
-                table = CType(Me.listView.DataSource, DataView).Table()
+                table = CType(Me.listView.DataSource, DataView).Table
             End If
 
             table.Rows.Add(table.NewRow())
@@ -198,12 +198,12 @@ Partial Friend NotInheritable Class DataBindContentControl
         End If
 
         Dim manager As CurrencyManager = CType(Me.listView.BindingContext(Me.listView.DataSource), CurrencyManager)
-        Dim selectedIndices As BetterListViewSelectedIndexCollection = Me.listView.SelectedIndices()
+        Dim selectedIndices As BetterListViewSelectedIndexCollection = Me.listView.SelectedIndices
         Dim focusedIndex As Integer
         ' When the position is bound, use the manager's position. Otherwise use the first selected
         ' index, or 0 if nothing is selected.
-        If Me.listView.DataBindPosition() Then
-            focusedIndex = manager.Position()
+        If Me.listView.DataBindPosition Then
+            focusedIndex = manager.Position
         Else
             focusedIndex = If(selectedIndices.Count <> 0, selectedIndices(0), 0)
         End If
@@ -226,7 +226,7 @@ Partial Friend NotInheritable Class DataBindContentControl
         ' Clamp the focus to the last remaining row. With 5 rows, focus at 4 and 2 rows removed,
         ' Count is 3 and focus becomes 2. If every row is removed, this gives -1.
         focusedIndex = Math.Min(focusedIndex, manager.Count - 1)
-        If Me.listView.DataBindPosition() Then
+        If Me.listView.DataBindPosition Then
             manager.Position = focusedIndex
 
         Else
