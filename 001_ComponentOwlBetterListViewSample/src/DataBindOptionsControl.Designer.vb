@@ -14,7 +14,7 @@ Partial Friend NotInheritable Class DataBindOptionsControl
     Me.groupBox1 = New System.Windows.Forms.GroupBox()
     Me.radioButtonDataSourceDataView = New System.Windows.Forms.RadioButton()
     Me.radioButtonDataSourceArrayString = New System.Windows.Forms.RadioButton()
-    Me.radioButtonDataSoureDataTable = New System.Windows.Forms.RadioButton()
+    Me.radioButtonDataSourceDataTable = New System.Windows.Forms.RadioButton()
     Me.radioButtonDataSourceListPerson = New System.Windows.Forms.RadioButton()
     Me.checkBoxOptionsBindPosition = New System.Windows.Forms.CheckBox()
     Me.groupBox2 = New System.Windows.Forms.GroupBox()
@@ -28,7 +28,7 @@ Partial Friend NotInheritable Class DataBindOptionsControl
     '
     Me.groupBox1.Controls.Add(Me.radioButtonDataSourceDataView)
     Me.groupBox1.Controls.Add(Me.radioButtonDataSourceArrayString)
-    Me.groupBox1.Controls.Add(Me.radioButtonDataSoureDataTable)
+    Me.groupBox1.Controls.Add(Me.radioButtonDataSourceDataTable)
     Me.groupBox1.Controls.Add(Me.radioButtonDataSourceListPerson)
     Me.groupBox1.FlatStyle = System.Windows.Forms.FlatStyle.System
     Me.groupBox1.Location = New System.Drawing.Point(0, 0)
@@ -66,19 +66,19 @@ Partial Friend NotInheritable Class DataBindOptionsControl
     Me.radioButtonDataSourceArrayString.UseVisualStyleBackColor = True
     AddHandler Me.radioButtonDataSourceArrayString.CheckedChanged, AddressOf Me.RadioButtonObjectOnCheckedChanged
     '
-    'radioButtonDataSoureDataTable
+    'radioButtonDataSourceDataTable
     '
-    Me.radioButtonDataSoureDataTable.Appearance = System.Windows.Forms.Appearance.Button
-    Me.radioButtonDataSoureDataTable.FlatStyle = System.Windows.Forms.FlatStyle.System
-    Me.radioButtonDataSoureDataTable.Location = New System.Drawing.Point(16, 128)
-    Me.radioButtonDataSoureDataTable.Name = "radioButtonDataSoureDataTable"
-    Me.radioButtonDataSoureDataTable.Size = New System.Drawing.Size(224, 40)
-    Me.radioButtonDataSoureDataTable.TabIndex = 9
-    Me.radioButtonDataSoureDataTable.TabStop = True
-    Me.radioButtonDataSoureDataTable.Text = "DataTable"
-    Me.radioButtonDataSoureDataTable.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-    Me.radioButtonDataSoureDataTable.UseVisualStyleBackColor = True
-    AddHandler Me.radioButtonDataSoureDataTable.CheckedChanged, AddressOf Me.RadioButtonObjectOnCheckedChanged
+    Me.radioButtonDataSourceDataTable.Appearance = System.Windows.Forms.Appearance.Button
+    Me.radioButtonDataSourceDataTable.FlatStyle = System.Windows.Forms.FlatStyle.System
+    Me.radioButtonDataSourceDataTable.Location = New System.Drawing.Point(16, 128)
+    Me.radioButtonDataSourceDataTable.Name = "radioButtonDataSourceDataTable"
+    Me.radioButtonDataSourceDataTable.Size = New System.Drawing.Size(224, 40)
+    Me.radioButtonDataSourceDataTable.TabIndex = 9
+    Me.radioButtonDataSourceDataTable.TabStop = True
+    Me.radioButtonDataSourceDataTable.Text = "DataTable"
+    Me.radioButtonDataSourceDataTable.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+    Me.radioButtonDataSourceDataTable.UseVisualStyleBackColor = True
+    AddHandler Me.radioButtonDataSourceDataTable.CheckedChanged, AddressOf Me.RadioButtonObjectOnCheckedChanged
     '
     'radioButtonDataSourceListPerson
     '
@@ -155,7 +155,7 @@ Partial Friend NotInheritable Class DataBindOptionsControl
   Private checkBoxOptionsBindPosition As System.Windows.Forms.CheckBox
   Private radioButtonDataSourceDataView As System.Windows.Forms.RadioButton
   Private radioButtonDataSourceArrayString As System.Windows.Forms.RadioButton
-  Private radioButtonDataSoureDataTable As System.Windows.Forms.RadioButton
+  Private radioButtonDataSourceDataTable As System.Windows.Forms.RadioButton
   Private radioButtonDataSourceListPerson As System.Windows.Forms.RadioButton
   Private groupBox2 As System.Windows.Forms.GroupBox
   Private comboBoxOptionsColumnBindingMethod As System.Windows.Forms.ComboBox

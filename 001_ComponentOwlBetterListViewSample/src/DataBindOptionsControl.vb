@@ -30,7 +30,7 @@ Partial Friend NotInheritable Class DataBindOptionsControl
         Return DataSourceType.ArrayString
       ElseIf radioButtonDataSourceListPerson.Checked Then
         Return DataSourceType.ListPerson
-      ElseIf radioButtonDataSoureDataTable.Checked Then
+      ElseIf radioButtonDataSourceDataTable.Checked Then
         Return DataSourceType.DataTable
       Else  ' If radioButtonDataSourceDataView.Checked
         Return DataSourceType.DataView
@@ -46,7 +46,7 @@ Partial Friend NotInheritable Class DataBindOptionsControl
         Case DataSourceType.ListPerson
           radioButtonDataSourceListPerson.Checked = True
         Case DataSourceType.DataTable
-          radioButtonDataSoureDataTable.Checked = True
+          radioButtonDataSourceDataTable.Checked = True
         Case DataSourceType.DataView
           radioButtonDataSourceDataView.Checked = True
         Case Else
@@ -204,7 +204,6 @@ Partial Friend NotInheritable Class DataBindOptionsControl
 
         ' Set display member
         listView.DisplayMember = displayMember
-        Exit Select
 
       ' The list view creates the columns itself when DataSource is set. Their style can only be
       ' changed after the bind below.
@@ -214,7 +213,6 @@ Partial Friend NotInheritable Class DataBindOptionsControl
         listView.DataBindColumns = True
 
         ' Automatically bind
-        Exit Select
 
       Case ColumnBindingMethod.Custom
         ' Set properties
@@ -233,7 +231,6 @@ Partial Friend NotInheritable Class DataBindOptionsControl
           }
           listView.Columns.Add(column)
         Next
-        Exit Select
 
       Case Else
         Throw New ApplicationException(String.Format("Unknown column binding method: '{0}'.", CurrentColumnBindingMethod))
@@ -255,8 +252,8 @@ Partial Friend NotInheritable Class DataBindOptionsControl
     If CurrentColumnBindingMethod = ColumnBindingMethod.Enabled Then
       ' These columns exist only because DataSource was set above. Moving this loop before the
       ' bind would leave nothing to style.
-      For Each bindListColumnBindable In listView.Columns
-        bindListColumnBindable.Style = BetterListViewColumnHeaderStyle.Sortable
+      For Each boundColumn In listView.Columns
+        boundColumn.Style = BetterListViewColumnHeaderStyle.Sortable
       Next
     End If
 

@@ -141,10 +141,10 @@ Friend NotInheritable Partial Class DragDropContentControl
 		If eventArgs.Button = MouseButtons.Left Then
 			' The number is used up even when the drag is cancelled, so names can skip
 			' numbers.
-			Dim imageTag As BetterListViewItem = New BetterListViewItem(imageDocumentNew, String.Format("New Item {0}", itemNumber))
+			Dim newItem As BetterListViewItem = New BetterListViewItem(imageDocumentNew, String.Format("New Item {0}", itemNumber))
 			itemNumber += 1
 			' The call blocks until the drag ends. Move is the only effect offered.
-			DoDragDrop(imageTag, DragDropEffects.Move)
+			DoDragDrop(newItem, DragDropEffects.Move)
 		End If
 	End Sub
 
@@ -230,15 +230,15 @@ Friend NotInheritable Partial Class DragDropContentControl
 
 		' Drags from the star panel carry a bare item. It is inserted as-is, without cloning.
 		If eventArgs.Data.GetDataPresent(GetType(BetterListViewItem)) Then
-			Dim itemTag As BetterListViewItem = DirectCast(eventArgs.Data.GetData(GetType(BetterListViewItem)), BetterListViewItem)
+			Dim newItem As BetterListViewItem = DirectCast(eventArgs.Data.GetData(GetType(BetterListViewItem)), BetterListViewItem)
 			Dim listItemEventArgs As BetterListViewItemDropEventArgs = TryCast(eventArgs, BetterListViewItemDropEventArgs)
 
 			If listItemEventArgs IsNot Nothing AndAlso listItemEventArgs.Item IsNot Nothing Then
 				Dim insertAt As Int32 = (If((listItemEventArgs.ItemDropPart = BetterListViewDropPart.Before), listItemEventArgs.Item.Index, listItemEventArgs.Item.Index + 1))
 
-				listViewTarget.Items.Insert(insertAt, itemTag)
+				listViewTarget.Items.Insert(insertAt, newItem)
 			Else
-				listViewTarget.Items.Add(itemTag)
+				listViewTarget.Items.Add(newItem)
 			End If
 		End If
 	End Sub

@@ -77,34 +77,33 @@ Friend NotInheritable Class OverviewSampleControl
 			}
 		})
 
-		Dim itemX As BetterListViewItem
 		' Rows are appended in call order. A sub-task takes its parent's group and the subtask
 		' icon. Sub-tasks follow their parent only because they are added right after it.
-		Dim itemA As BetterListViewItem = AddTaskItem(listView, "Fix cofee machine in sales dept", TaskPriority.High, New DateTime(2011, 7, 1), 33, 0, Nothing)
+		Dim coffeeTask As BetterListViewItem = AddTaskItem(listView, "Fix cofee machine in sales dept", TaskPriority.High, New DateTime(2011, 7, 1), 33, 0, Nothing)
 
-		itemX = New BetterListViewItem("Notes: Maybe some rock-hard beans stuck in it.") With {
+		Dim notesItem As New BetterListViewItem("Notes: Maybe some rock-hard beans stuck in it.") With {
 			.Font = New Font("Tahoma", 9.0F, FontStyle.Italic),
 			.Image = iconNotes,
 			.ForeColor = Color.Gray,
-			.Group = itemA.Group
+			.Group = coffeeTask.Group
 		}
-		listView.Items.Add(itemX)
+		listView.Items.Add(notesItem)
 		AddTaskItem(listView, "Check Pete's tablet", TaskPriority.Medium, New DateTime(2011, 6, 20), 0, 0, Nothing)
 
 		' Without a date, the Date Created text is empty and the key is Date.MinValue, so the
 		' row sorts before any dated task.
-		Dim itemY As BetterListViewItem = AddTaskItem(listView, "Fix issues no. 314 - 316", TaskPriority.Urgent, Nothing, 0, 0, Nothing)
-		AddTaskItem(listView, "Issue no. 314: The robotic cat keeps barking", TaskPriority.Low, New DateTime(2010, 5, 15), 20, 0, itemY)
-		Dim itemB As BetterListViewItem = AddTaskItem(listView, "Issue no. 315: Tighten all the screws", TaskPriority.Low, New DateTime(2010, 5, 20), 45, 0, itemY)
-		AddTaskItem(listView, "Issue no. 316: Fix automatic backup", TaskPriority.Low, New DateTime(2010, 4, 7), 7, 0, itemY)
+		Dim issuesTask As BetterListViewItem = AddTaskItem(listView, "Fix issues no. 314 - 316", TaskPriority.Urgent, Nothing, 0, 0, Nothing)
+		AddTaskItem(listView, "Issue no. 314: The robotic cat keeps barking", TaskPriority.Low, New DateTime(2010, 5, 15), 20, 0, issuesTask)
+		AddTaskItem(listView, "Issue no. 315: Tighten all the screws", TaskPriority.Low, New DateTime(2010, 5, 20), 45, 0, issuesTask)
+		AddTaskItem(listView, "Issue no. 316: Fix automatic backup", TaskPriority.Low, New DateTime(2010, 4, 7), 7, 0, issuesTask)
 
 		AddTaskItem(listView, "Replace fan in my notebook", TaskPriority.Medium, New DateTime(2011, 3, 10), 12, 0, Nothing)
 
 		' Group index 1 is "Tasks for Susan". An index outside Groups throws.
 		AddTaskItem(listView, "Golf on Monday!", TaskPriority.Medium, New DateTime(2011, 7, 25), 7, 1, Nothing)
-		Dim itemC As BetterListViewItem = AddTaskItem(listView, "Learn piano", TaskPriority.High, New DateTime(2004, 1, 28), 50, 1, Nothing)
-		AddTaskItem(listView, "Find a good teacher", TaskPriority.Low, New DateTime(2009, 3, 3), 60, 1, itemC)
-		AddTaskItem(listView, "Buy a digital piano", TaskPriority.Low, New DateTime(2008, 1, 16), 0, 1, itemC)
+		Dim pianoTask As BetterListViewItem = AddTaskItem(listView, "Learn piano", TaskPriority.High, New DateTime(2004, 1, 28), 50, 1, Nothing)
+		AddTaskItem(listView, "Find a good teacher", TaskPriority.Low, New DateTime(2009, 3, 3), 60, 1, pianoTask)
+		AddTaskItem(listView, "Buy a digital piano", TaskPriority.Low, New DateTime(2008, 1, 16), 0, 1, pianoTask)
 
 		listView.BackColor = Color.White
 		listView.BackgroundImage = imageBackground
@@ -215,19 +214,19 @@ Friend NotInheritable Class OverviewSampleControl
 	''' % Done get no text, only a key holding the raw value.
 	''' </summary>
 	Private Function AddTaskItem(listView As TaskListView, name As String, priority As TaskPriority, creationDate As Date?, percentDone As Short, groupIndex As Integer, parentTaskItem As BetterListViewItem) As BetterListViewItem
-		Dim subItem1 As New BetterListViewSubItem() With {
+		Dim subItemPriority As New BetterListViewSubItem() With {
 			.AlignHorizontal = TextAlignmentHorizontal.Center,
 			.Key = priority
 		}
-		Dim subItem2 As New BetterListViewSubItem() With {
+		Dim subItemDateCreated As New BetterListViewSubItem() With {
 			.AlignHorizontal = TextAlignmentHorizontal.Center,
 			.Key = If(creationDate.HasValue, creationDate.Value, Date.MinValue),
 			.Text = If(Not creationDate.HasValue, String.Empty, creationDate.Value.ToShortDateString())
 		}
-		Dim subItem3 As New BetterListViewSubItem() With {
+		Dim subItemPercentDone As New BetterListViewSubItem() With {
 			.Key = percentDone
 		}
-		Dim subItem4 As New BetterListViewSubItem() With {
+		Dim subItemUrgent As New BetterListViewSubItem() With {
 			.Image = If(priority = TaskPriority.Urgent, iconUrgent, Nothing),
 			.Key = priority = TaskPriority.Urgent
 		}
@@ -240,7 +239,7 @@ Friend NotInheritable Class OverviewSampleControl
 			.UseItemStyleForSubItems = False
 		}
 		' This order must match the columns added in the constructor.
-		item.SubItems.AddRange(New BetterListViewSubItem() {subItem1, subItem2, subItem3, subItem4})
+		item.SubItems.AddRange(New BetterListViewSubItem() {subItemPriority, subItemDateCreated, subItemPercentDone, subItemUrgent})
 		listView.Items.Add(item)
 
 		Return item

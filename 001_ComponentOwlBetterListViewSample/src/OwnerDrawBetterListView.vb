@@ -136,10 +136,10 @@ Friend NotInheritable Class OwnerDrawBetterListView
   ''' A <see cref="BetterListViewDrawGroupEventArgs" /> that contains the event data.
   ''' </param>
   Protected Overrides Sub OnDrawGroup(eventArgs As BetterListViewDrawGroupEventArgs)
-    Dim isSavedGroup As Boolean = eventArgs.Group.Index = 1
+    Dim isOwnerDrawnGroup As Boolean = eventArgs.Group.Index = 1
 
     ' These flags must be set before the base call, which reads them while drawing.
-    If isSavedGroup Then
+    If isOwnerDrawnGroup Then
       eventArgs.DrawExpandButton = False
       eventArgs.DrawSeparator = False
     End If
@@ -163,9 +163,9 @@ Friend NotInheritable Class OwnerDrawBetterListView
     End If
 
     Dim pen As Pen = New Pen(Color.FromArgb(128, Color.Coral), 3.0!)
-    Dim vertivalSeparatorCenter As Integer = eventArgs.GroupBounds.BoundsInner.Top + eventArgs.GroupBounds.BoundsInner.Bottom >> 1
+    Dim verticalSeparatorCenter As Integer = eventArgs.GroupBounds.BoundsInner.Top + eventArgs.GroupBounds.BoundsInner.Bottom >> 1
     pen.DashStyle = DashStyle.Dot
-    eventArgs.Graphics.DrawLine(pen, verticalSeparatorLeft, vertivalSeparatorCenter, verticalSeparatorRight, vertivalSeparatorCenter)
+    eventArgs.Graphics.DrawLine(pen, verticalSeparatorLeft, verticalSeparatorCenter, verticalSeparatorRight, verticalSeparatorCenter)
     pen.Dispose()
   End Sub
 

@@ -52,7 +52,7 @@ Friend NotInheritable Class TaskListView
 			column = DirectCast(Columns(subItem.Index), TaskListViewColumnHeader)
 			Select Case column.ColumnType
 				Case TaskListViewColumnType.Priority
-					' The bar is (padding - 9) pixels wide and two thirds of the cell high. With
+					' The bar is (widthBarOuter - 9) pixels wide and two thirds of the cell high. With
 					' width > 9 and height > 3, both stay positive.
 					If columnBounds.Width <= 9 OrElse columnBounds.Height <= 3 OrElse (Not TypeOf subItem.Key Is TaskPriority) Then
 						Continue For
@@ -77,14 +77,14 @@ Friend NotInheritable Class TaskListView
 					End Select
 					If Not colorBackground.IsEmpty Then
 						' The bar's outer width is capped at 105 and centred. For a 200-pixel
-						' cell, padding is 105, the left offset is 4 + 47 = 51 and the bar is 96
+						' cell, widthBarOuter is 105, the left offset is 4 + 47 = 51 and the bar is 96
 						' wide.
-						Dim padding As Integer = Math.Min(columnBounds.Width, 105)
+						Dim widthBarOuter As Integer = Math.Min(columnBounds.Width, 105)
 						' For an 18-pixel cell, the bar is 12 high.
 						Dim heightBar As Integer = CInt(columnBounds.Height * 2 / 3)
 						' columnBounds now holds the bar, so the priority text below is centred
 						' and clipped to the bar, not to the cell.
-						columnBounds = New Rectangle(columnBounds.Left + 4 + (columnBounds.Width - padding >> 1), columnBounds.Top + (columnBounds.Height - heightBar >> 1), padding - 9, heightBar)
+						columnBounds = New Rectangle(columnBounds.Left + 4 + (columnBounds.Width - widthBarOuter >> 1), columnBounds.Top + (columnBounds.Height - heightBar >> 1), widthBarOuter - 9, heightBar)
 						Dim boundsBarGradient As Rectangle = New Rectangle(columnBounds.Left, columnBounds.Top, columnBounds.Width, columnBounds.Height >> 1)
 						' The gradient runs from the window colour to the midpoint of the window
 						' and bar colours. For Low (191, 223, 191) on white, the end colour is

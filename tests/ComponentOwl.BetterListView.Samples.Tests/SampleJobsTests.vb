@@ -179,7 +179,7 @@ Public Class SampleJobsTests
 		Dim listView As BetterListView = sample.ListView
 		Dim grid As DataGridView = sample.ContentControl.Controls.OfType(Of DataGridView)().Single()
 
-		Find(sample.OptionsControl, "radioButtonDataSoureDataTable").PerformClick()
+		Find(sample.OptionsControl, "radioButtonDataSourceDataTable").PerformClick()
 		Dim item As BetterListViewItem = listView.Items(1)
 		Click(listView, Centre(item.Bounds.BoundsOuter))
 		EditSelected(listView, 1, "Ana T", Keys.Enter)
