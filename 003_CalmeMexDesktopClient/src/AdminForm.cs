@@ -106,7 +106,7 @@ namespace CalmeMex.Desktop.Client
             }
 
 
-            _mainForm.SetMarqueeActve(true);
+            _mainForm.SetMarqueeActive(true);
             Application.UseWaitCursor = true;
             // This lets the marquee and wait cursor paint before the editor is built on the UI
             // thread.
@@ -125,7 +125,7 @@ namespace CalmeMex.Desktop.Client
             // Pending messages for the newly added editor are processed before the busy indicators
             // are cleared.
             Application.DoEvents();
-            _mainForm.SetMarqueeActve(false);
+            _mainForm.SetMarqueeActive(false);
             Application.UseWaitCursor = false;
 
             _currentEditorContainer.SaveChanges += template_SaveChanges;

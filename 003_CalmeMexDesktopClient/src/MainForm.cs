@@ -397,7 +397,7 @@ namespace CalmeMex.Desktop.Client
                     && UserContext.LoginResult.Successful)
                 {
                     var text = $"Logged in to {Settings.Default.WhiteLabelName}";
-                    NotifyUser.ShowBaloonTip(this, text);
+                    NotifyUser.ShowBalloonTip(this, text);
                 }
             }
             finally
@@ -442,7 +442,7 @@ namespace CalmeMex.Desktop.Client
             {
                 log.Debug("User does not have a pass phrase");
 
-                NotifyUser.ShowBaloonTip(this, "Initialising your secure logon account step 1 of 2...");
+                NotifyUser.ShowBalloonTip(this, "Initialising your secure logon account step 1 of 2...");
                 var response = await LogonService.InitialiseUserPassPhraseAsync();
                 if (!response.Successful)
                 {
@@ -533,7 +533,7 @@ namespace CalmeMex.Desktop.Client
             {
                 SaveFormLocation();
                 ShowHideWindow();
-                NotifyUser.ShowBaloonTip(this, Settings.Default.WhiteLabelName + " minimised to notification tray.");
+                NotifyUser.ShowBalloonTip(this, Settings.Default.WhiteLabelName + " minimised to notification tray.");
                 return true;
             }
 
@@ -718,7 +718,7 @@ namespace CalmeMex.Desktop.Client
         }
 
 
-        public void SetMarqueeActve(bool active)
+        public void SetMarqueeActive(bool active)
         {
 
         }

@@ -459,7 +459,7 @@ namespace CalmeMex.Desktop.Client
 				log.Debug("Bookmark !! FOUND !! for " + bmApp.Bookmark.PathToApp);
 				// Cleared so this bookmark loses its launch preference for later matches.
 				bmApp.Bookmark.LaunchedByApp = false;
-				NotifyUser.ShowAutoLoginBaloonTip((MainForm)MdiParent, bmApp.Bookmark);
+				NotifyUser.ShowAutoLoginBalloonTip((MainForm)MdiParent, bmApp.Bookmark);
 				LauncherFactory.Launch(_mainForm.BookmarkService, bmApp, null);
 			}
 		}
@@ -969,7 +969,7 @@ namespace CalmeMex.Desktop.Client
 
 		private void toolStripButton1_Click(object sender, EventArgs e)
 		{
-			NotifyUser.ShowBaloonTip(_mainForm, "Auto Changing Passwords");
+			NotifyUser.ShowBalloonTip(_mainForm, "Auto Changing Passwords");
 
 			// Skips bookmarks without a template or credentials. Every child action of type 101
 			// launches, so one bookmark can launch more than once.

@@ -10,12 +10,12 @@ namespace CalmeMex.Desktop.Client.Support
     {
         private const int TipMilliseconds = 3000;
 
-        public static void ShowBaloonTip(MainForm mainForm, string text)
+        public static void ShowBalloonTip(MainForm mainForm, string text)
         {
             Show(mainForm, mainForm.Text, text);
         }
 
-        public static void ShowAutoLoginBaloonTip(MainForm mainForm, DesktopBookmark bookmark)
+        public static void ShowAutoLoginBalloonTip(MainForm mainForm, DesktopBookmark bookmark)
         {
             Show(mainForm, "Automatic Login", $"Logging in to {bookmark.Title}");
         }
