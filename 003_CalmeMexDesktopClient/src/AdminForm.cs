@@ -112,7 +112,7 @@ namespace CalmeMex.Desktop.Client
             // thread.
             Application.DoEvents();
 
-            var requiresRestart = _mainForm.BookmarkService.AllTemplates.Any(p => p.TemplateTypeId == 102);
+            var requiresRestart = _mainForm.BookmarkService.AllTemplates.Any(p => p.TemplateTypeId == DesktopApplicationTemplate.RequestNew);
             _currentEditorContainer = new EditorContainer("Application Template")
                                       {
                                           Editor = new ApplicationTemplateEditor(_mainForm, _currentTemplate, requiresRestart),
@@ -189,7 +189,7 @@ namespace CalmeMex.Desktop.Client
                     var origTemplate = editor.OriginalTemplate;
                     var newTemplate = editor.Template;
                     // A desktop application template without a path to the application is flagged as invalid.
-                    if (newTemplate.TemplateTypeId == 100 && string.IsNullOrEmpty(newTemplate.PathToApp))
+                    if (newTemplate.TemplateTypeId == DesktopApplicationTemplate.DesktopApplication && string.IsNullOrEmpty(newTemplate.PathToApp))
                     {
                         var caption = "Invalid Template";
                         const string message = "The template does not have a path set so will be flagged as invalid.";
@@ -380,8 +380,7 @@ namespace CalmeMex.Desktop.Client
         // User has requested a web-login template https://<host>/AddMyLogin?url=http%3A%2F%2Fxyz from the browser
         public void DoWebTemplateFromUserRequest(string url)
         {
-            const int chosenTemplate = 101;
-            AddNewWebTemplate(chosenTemplate);
+            AddNewWebTemplate(DesktopApplicationTemplate.WebLogin);
             MainForm.ScriptService.UrlReceivedFromTrainer(url);
         }
 

@@ -1013,7 +1013,7 @@ namespace CalmeMex.Desktop.Client
                 WorkflowService = new MimevelWorkflowService(UserContext, Settings.Default.WorkflowProvider);
                 // Workflows are loaded only when online. An offline or cached login skips them
                 // entirely.
-                await WorkflowService.LoadWorkflowModelsAsync(new List<int> { 1000 }, true);
+                await WorkflowService.LoadWorkflowModelsAsync(new List<int> { WorkflowModel.NewApplicationTemplate }, true);
                 await WorkflowService.LoadUserWorkflowInstancesAsync();
 
                 // upgrade if required and allowed

@@ -214,7 +214,7 @@ namespace CalmeMex.Desktop.Client
 				return;
 			}
 
-			if (bookmark.ApplicationTemplate.TemplateTypeId == 103)
+			if (bookmark.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.VaultEntry)
 			{
 				// The audit call is not awaited; the dialog opens straight away.
 				var task = Task.Run(() => _mainForm.BookmarkService.AuditBookmarkAction(bookmark, AuditAction.Launched));
@@ -224,7 +224,7 @@ namespace CalmeMex.Desktop.Client
 					frm.ShowDialog(this);
 				}
 			}
-			else if (bookmark.ApplicationTemplate.TemplateTypeId == 100 && !bookmark.ApplicationTemplate.ApplicationExistsOnPC)
+			else if (bookmark.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.DesktopApplication && !bookmark.ApplicationTemplate.ApplicationExistsOnPC)
 			{
 				const string title = "Application Not Found";
 				string prompt = "The program file for this login can not be found on your computer." +
@@ -695,9 +695,9 @@ namespace CalmeMex.Desktop.Client
 
 			var cancelled = false;
 
-			// A null template, or template type 100 or 103, uses the desktop dialog; everything
+			// A null template, a desktop application or a vault entry uses the desktop dialog; everything
 			// else uses the web dialog.
-			if (_currentBookmark.ApplicationTemplate == null || _currentBookmark.ApplicationTemplate.TemplateTypeId == 100 || _currentBookmark.ApplicationTemplate.TemplateTypeId == 103)
+			if (_currentBookmark.ApplicationTemplate == null || _currentBookmark.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.DesktopApplication || _currentBookmark.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.VaultEntry)
 			{
 				using (var frm = new DesktopBookmarkDialog(_currentBookmark, _mainForm, EditorsAreReadOnly))
 				{
@@ -971,7 +971,7 @@ namespace CalmeMex.Desktop.Client
 		{
 			NotifyUser.ShowBalloonTip(_mainForm, "Auto Changing Passwords");
 
-			// Skips bookmarks without a template or credentials. Every child action of type 101
+			// Skips bookmarks without a template or credentials. Every change-password child action
 			// launches, so one bookmark can launch more than once.
 			foreach (DesktopBookmark bookmark in _mainForm.AllBookmarks)
 			{
@@ -981,7 +981,7 @@ namespace CalmeMex.Desktop.Client
 				}
 				foreach (ApplicationChildAction childAction in bookmark.ApplicationTemplate.ChildActions)
 				{
-					if (childAction.ChildActionTypeId == 101)
+					if (childAction.ChildActionTypeId == ApplicationChildAction.ChangePassword)
 					{
 						if (_currentBookmark != bookmark)
 						{

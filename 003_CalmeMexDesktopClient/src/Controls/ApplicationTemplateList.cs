@@ -159,9 +159,9 @@ namespace CalmeMex.Desktop.Client.Controls
         {
             if (templates == null) return;
                 // Sorting applies to this snapshot only. The BindingList itself keeps its own
-                // order, except that the "request new" template (102) stays last, as the picker
+                // order, except that the "request new" template stays last, as the picker
                 // puts it.
-                foreach (var t in templates.OrderBy(s => s.TemplateTypeId == 102).ThenBy(s => s.ApplicationName))
+                foreach (var t in templates.OrderBy(s => s.TemplateTypeId == DesktopApplicationTemplate.RequestNew).ThenBy(s => s.ApplicationName))
                 {
                     DisplayTemplate(t);
                 }

@@ -64,15 +64,15 @@ namespace CalmeMex.Desktop.Client.Controls
 		{
 			_mainForm = mainForm;
 			BindingList<DesktopApplicationTemplate> binding = new BindingList<DesktopApplicationTemplate>();
-			// Templates with TemplateTypeId 102 are left out of this name-sorted list; the first
+			// Request-new templates are left out of this name-sorted list; the first
 			// one found is appended at the end below.
-			var existing = _mainForm.BookmarkService.AllTemplates.Where(p => p.TemplateTypeId != 102).OrderBy(o => o.ApplicationName);
+			var existing = _mainForm.BookmarkService.AllTemplates.Where(p => p.TemplateTypeId != DesktopApplicationTemplate.RequestNew).OrderBy(o => o.ApplicationName);
 			if (existing != null)
 			{
 				binding = new BindingList<DesktopApplicationTemplate>(existing.ToList());
 				this._existingTemplates = binding;
 			}
-			var newtemplates = _mainForm.BookmarkService.AllTemplates.FirstOrDefault(p => p.TemplateTypeId == 102);
+			var newtemplates = _mainForm.BookmarkService.AllTemplates.FirstOrDefault(p => p.TemplateTypeId == DesktopApplicationTemplate.RequestNew);
 			if (newtemplates != null)
 			{
 				binding.Add(newtemplates);

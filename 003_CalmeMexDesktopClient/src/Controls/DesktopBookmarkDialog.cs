@@ -45,9 +45,9 @@ namespace CalmeMex.Desktop.Client.Controls
 			// rather than disabled.
 			this.desktopBookmarkEditor1.IsReadOnly = mainForm.BookmarkService.UserDataCache.IsReadOnly | readOnly;
 			this.simpleButtonSave.Visible = !this.desktopBookmarkEditor1.IsReadOnly;
-			// Only templates with TemplateTypeId 103 get the vault-entry titles; all others keep
+			// Only vault-entry templates get the vault-entry titles; all others keep
 			// the designer title.
-			if (bookmarkToEdit.ApplicationTemplate.TemplateTypeId == 103)
+			if (bookmarkToEdit.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.VaultEntry)
 			{
 				if (this.desktopBookmarkEditor1.IsReadOnly)
 				{
