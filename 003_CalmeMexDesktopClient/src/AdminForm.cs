@@ -302,12 +302,12 @@ namespace CalmeMex.Desktop.Client
 
             PopulateTemplateNavigatorGroup(applicationTemplateNavigator, BetterListViewView.SmallIcon);
             // Workgroups are shown sorted by name.
-            PopulateWorkgroupNavigatorGroup(workgroupListControl, _mainForm.AllGroups.OrderBy(ks => ks.Name), BetterListViewView.SmallIcon);
+            PopulateWorkgroupNavigatorGroup(workgroupListControl, _mainForm.AllGroups.OrderBy(workgroup => workgroup.Name), BetterListViewView.SmallIcon);
         }
 
-        void PopulateWorkgroupNavigatorGroup(WorkgroupList workgroupList, IEnumerable<DesktopWorkgroup> templates, BetterListViewView view)
+        void PopulateWorkgroupNavigatorGroup(WorkgroupList workgroupList, IEnumerable<DesktopWorkgroup> workgroups, BetterListViewView view)
         {
-            workgroupListControl.Workgroups = templates;
+            workgroupListControl.Workgroups = workgroups;
             workgroupListControl.View = view;
             SubscribeToWorkgroupList(workgroupList);
         }

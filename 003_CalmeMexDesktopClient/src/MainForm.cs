@@ -537,9 +537,9 @@ namespace CalmeMex.Desktop.Client
                 return true;
             }
 
-            string s = "Confirm Application Closing";
+            string caption = "Confirm Application Closing";
             string txt = "Do you wish to close " + Settings.Default.WhiteLabelName + "?";
-            if (MessageBox.Show(this, txt, s, MessageBoxButtons.YesNo,
+            if (MessageBox.Show(this, txt, caption, MessageBoxButtons.YesNo,
                 MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) == DialogResult.No)
             {
                 // The flag is reset on "No" so that the next title-bar close minimises again
@@ -888,10 +888,10 @@ namespace CalmeMex.Desktop.Client
 
         #region Logout and Login Code
 
-        public async Task UserLoggedInSuccessfullyAsync(bool FetchData)
+        public async Task UserLoggedInSuccessfullyAsync(bool fetchData)
         {
             Invoke(new Action(ShowLoginStatus));
-            if (FetchData)
+            if (fetchData)
             {
                 await LoadDataOpenMdiBeforeDataAsync();
             }

@@ -474,13 +474,13 @@ namespace CalmeMex.Desktop.Client
 
 			FileInfo fileInfoThis = new FileInfo(System.Windows.Forms.Application.ExecutablePath);
 			FileInfo fileInfoProcess = new FileInfo(processFilename);
-			string path1 = fileInfoThis.GetRelativePathTo(fileInfoProcess);
+			string relativePath = fileInfoThis.GetRelativePathTo(fileInfoProcess);
 			// A bookmark matches by relative-path suffix or by the full path. The second test
 			// needs processFilename already lower-cased, as GetProcessFilename returns it. A null
 			// Bookmarks gives an empty list, never null.
 			return bookmarkList.Bookmarks?.Where<DesktopBookmark>(p =>
 				!string.IsNullOrEmpty(p.PathToApp) &&
-				(p.PathToApp.ToLowerInvariant().EndsWith(path1)
+				(p.PathToApp.ToLowerInvariant().EndsWith(relativePath)
 					|| p.PathToApp.ToLowerInvariant() == processFilename)
 			).ToList();
 		}
@@ -616,7 +616,7 @@ namespace CalmeMex.Desktop.Client
 				}
 			}
 
-			// Order matters: group credentials are copied before the editor opens. IsNew then
+			// Order matters: group credentials are copied before the editor opens. isNew then
 			// saves an untouched new login and removes a cancelled one.
 			_currentBookmark = _mainForm.BookmarkService.CreateNewBookmark(template);
 			HandleNewGroupedPasswordBookmark();
@@ -672,7 +672,7 @@ namespace CalmeMex.Desktop.Client
 
 		}
 
-		private void EditCurrentBookmark(bool IsNew = false)
+		private void EditCurrentBookmark(bool isNew = false)
 		{
 			if (_mainForm.BookmarkService.UserDataCache.IsDisabled)
 			{
@@ -722,7 +722,7 @@ namespace CalmeMex.Desktop.Client
 						}
 						else
 						{
-							if (IsNew)
+							if (isNew)
 							{
 								_mainForm.SaveBookmarkData();
 							}
@@ -755,7 +755,7 @@ namespace CalmeMex.Desktop.Client
 						}
 						else
 						{
-							if (IsNew)
+							if (isNew)
 							{
 								_mainForm.SaveBookmarkData();
 							}
@@ -765,7 +765,7 @@ namespace CalmeMex.Desktop.Client
 				}
 			}
 
-			if (cancelled && IsNew)
+			if (cancelled && isNew)
 			{
 				_mainForm.BookmarkService.RemoveBookmark(_currentBookmark);
 			}
@@ -967,7 +967,7 @@ namespace CalmeMex.Desktop.Client
 			EditCurrentBookmark();
 		}
 
-		private void toolStripButton1_Click(object sender, EventArgs e)
+		private void toolStripButtonAutoChangePasswords_Click(object sender, EventArgs e)
 		{
 			NotifyUser.ShowBalloonTip(_mainForm, "Auto Changing Passwords");
 
@@ -1045,7 +1045,7 @@ namespace CalmeMex.Desktop.Client
 		private ToolStripButton toolStripButtonEdit;
 		private ToolStripButton toolStripButtonSettings;
 		private ToolStripButton toolStripButtonSignalRTest;
-		private ToolStripButton toolStripButton1;
+		private ToolStripButton toolStripButtonAutoChangePasswords;
 		private ToolStripButton toolStripButtonLogout;
 
 		/// <summary>
@@ -1074,7 +1074,7 @@ namespace CalmeMex.Desktop.Client
 			this.toolStripButtonEdit = new System.Windows.Forms.ToolStripButton();
 			this.toolStripButtonSettings = new System.Windows.Forms.ToolStripButton();
 			this.toolStripButtonSignalRTest = new System.Windows.Forms.ToolStripButton();
-			this.toolStripButton1 = new System.Windows.Forms.ToolStripButton();
+			this.toolStripButtonAutoChangePasswords = new System.Windows.Forms.ToolStripButton();
 			this.toolStripButtonLogout = new System.Windows.Forms.ToolStripButton();
 			this.label1 = new System.Windows.Forms.Label();
 			this.bannerTextProvider1 = new Syncfusion.Windows.Forms.BannerTextProvider(this.components);
@@ -1118,7 +1118,7 @@ namespace CalmeMex.Desktop.Client
             this.toolStripButtonEdit,
             this.toolStripButtonSettings,
             this.toolStripButtonSignalRTest,
-            this.toolStripButton1,
+            this.toolStripButtonAutoChangePasswords,
             this.toolStripButtonLogout});
 			this.toolStripExLogout.Location = new System.Drawing.Point(0, 2);
 			this.toolStripExLogout.Margin = new System.Windows.Forms.Padding(2, 0, 2, 0);
@@ -1293,15 +1293,15 @@ namespace CalmeMex.Desktop.Client
 			this.toolStripButtonSignalRTest.ToolTipText = "Show the browser add-ons connected to the client.";
 			this.toolStripButtonSignalRTest.Click += new System.EventHandler(this.toolStripButtonSignalRTest_Click);
 			// 
-			// toolStripButton1
+			// toolStripButtonAutoChangePasswords
 			// 
-			this.toolStripButton1.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text;
-			this.toolStripButton1.Name = "toolStripButton1";
-			this.toolStripButton1.Size = new System.Drawing.Size(81, 132);
-			this.toolStripButton1.Text = "Auto Change Passwords";
-			this.toolStripButton1.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
-			this.toolStripButton1.ToolTipText = "Run the change-password action of every login that has one.";
-			this.toolStripButton1.Click += new System.EventHandler(this.toolStripButton1_Click);
+			this.toolStripButtonAutoChangePasswords.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text;
+			this.toolStripButtonAutoChangePasswords.Name = "toolStripButtonAutoChangePasswords";
+			this.toolStripButtonAutoChangePasswords.Size = new System.Drawing.Size(81, 132);
+			this.toolStripButtonAutoChangePasswords.Text = "Auto Change Passwords";
+			this.toolStripButtonAutoChangePasswords.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
+			this.toolStripButtonAutoChangePasswords.ToolTipText = "Run the change-password action of every login that has one.";
+			this.toolStripButtonAutoChangePasswords.Click += new System.EventHandler(this.toolStripButtonAutoChangePasswords_Click);
 			// 
 			// toolStripButtonLogout
 			// 

@@ -213,31 +213,31 @@ namespace CalmeMex.Desktop.Client.Controls
         /// </summary>
         private void betterListView_HitTestChanged(object sender, BetterListViewHitTestChangedEventArgs eventArgs)
         {
-            var info1 = eventArgs.HitTestInfoNew;
+            var hitTestInfo = eventArgs.HitTestInfoNew;
 
-            if ((info1.Locations & BetterListViewHitTestLocations.StretchFillBelow) == BetterListViewHitTestLocations.StretchFillBelow)
+            if ((hitTestInfo.Locations & BetterListViewHitTestLocations.StretchFillBelow) == BetterListViewHitTestLocations.StretchFillBelow)
             {
-                if (!info1.ItemDisplay.Selected) return;
+                if (!hitTestInfo.ItemDisplay.Selected) return;
 
                 // Any pointer movement since the click makes the positions differ, so hover alone
                 // raises nothing.
-                if (info1.MousePosition.X != _mouseX) return;
+                if (hitTestInfo.MousePosition.X != _mouseX) return;
 
-                if (info1.MousePosition.Y != _mouseY) return;
+                if (hitTestInfo.MousePosition.Y != _mouseY) return;
 
                 // The selection is reset to this single item before ItemLeftClick or
                 // ItemRightClick is raised, so handlers reading SelectedTemplate see the clicked
                 // template.
                 betterListView.SelectedItems.Clear();
-                betterListView.SelectedItems.Add(info1.ItemDisplay);
+                betterListView.SelectedItems.Add(hitTestInfo.ItemDisplay);
 
                 if (_leftButton)
                 {
-                    LeftClickOnItem(info1.ItemDisplay);
+                    LeftClickOnItem(hitTestInfo.ItemDisplay);
                 }
                 else
                 {
-                    RightClickOnItem(info1.ItemDisplay);
+                    RightClickOnItem(hitTestInfo.ItemDisplay);
                 }
             }
         }

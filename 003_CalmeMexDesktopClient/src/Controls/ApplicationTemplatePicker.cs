@@ -72,10 +72,10 @@ namespace CalmeMex.Desktop.Client.Controls
 				binding = new BindingList<DesktopApplicationTemplate>(existing.ToList());
 				this._existingTemplates = binding;
 			}
-			var newtemplates = _mainForm.BookmarkService.AllTemplates.FirstOrDefault(p => p.TemplateTypeId == DesktopApplicationTemplate.RequestNew);
-			if (newtemplates != null)
+			var requestNewTemplate = _mainForm.BookmarkService.AllTemplates.FirstOrDefault(p => p.TemplateTypeId == DesktopApplicationTemplate.RequestNew);
+			if (requestNewTemplate != null)
 			{
-				binding.Add(newtemplates);
+				binding.Add(requestNewTemplate);
 			}
 			Templates = binding;
 			// An empty list leaves nothing to choose, so Select stays disabled.

@@ -68,17 +68,17 @@ namespace CalmeMex.Desktop.Client.Controls
 		{
 			// An unchanged password needs no confirmation and counts as accepted.
 			if (newPassword == oldPassword) return true;
-			string pswcheck = null, errormessage;
+			string caption = null, message;
 			// A policy failure is a warning, not a block: the user may still continue, with No as
 			// the default button.
 			if (policy != null && !Service.Helpers.PasswordGenerator.ValidatePassword(newPassword, policy))
 			{
-				pswcheck = "Password Does Not Meet Policy";
-				errormessage = "Your password does not meet the required settings.\r\n\r\n" + policy.ToString();
-				errormessage += "\r\n\r\nAre you sure you wish to continue with this change?";
+				caption = "Password Does Not Meet Policy";
+				message = "Your password does not meet the required settings.\r\n\r\n" + policy.ToString();
+				message += "\r\n\r\nAre you sure you wish to continue with this change?";
 				if (MessageBox.Show(this,
-					errormessage,
-					pswcheck,
+					message,
+					caption,
 					MessageBoxButtons.YesNo,
 					MessageBoxIcon.Question,
 					MessageBoxDefaultButton.Button2) == DialogResult.No)
@@ -86,12 +86,12 @@ namespace CalmeMex.Desktop.Client.Controls
 					return false;
 				}
 			}
-			pswcheck = "Confirm Password Change";
-			errormessage = string.Format("Please confirm that you have also changed the password on '{0}' before saving.", _bookmark.Title);
+			caption = "Confirm Password Change";
+			message = string.Format("Please confirm that you have also changed the password on '{0}' before saving.", _bookmark.Title);
 			// Returns true only on Yes here; either answer is followed by a notice of the outcome.
 			if (MessageBox.Show(this,
-				errormessage,
-				pswcheck,
+				message,
+				caption,
 				MessageBoxButtons.YesNo,
 				MessageBoxIcon.Question,
 				MessageBoxDefaultButton.Button2) == DialogResult.Yes)

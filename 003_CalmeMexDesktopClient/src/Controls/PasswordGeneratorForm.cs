@@ -17,7 +17,7 @@ namespace CalmeMex.Desktop.Client.Controls
         private SimpleButton simpleButtonClipboard;
         private SimpleButton simpleButtonClose;
         private SimpleButton simpleButtonUsePwd;
-        private Button button1;
+        private Button buttonGenerate;
 
         public PasswordPolicy PasswordPolicy
         {
@@ -71,7 +71,7 @@ namespace CalmeMex.Desktop.Client.Controls
         /// <summary>
         /// Handles the unlabelled icon button beside the password box.
         /// </summary>
-        private void simpleButtonGenerate_Click(object sender, EventArgs e)
+        private void buttonGenerate_Click(object sender, EventArgs e)
         {
             Generate();
         }
@@ -100,7 +100,7 @@ namespace CalmeMex.Desktop.Client.Controls
             simpleButtonClipboard = new SimpleButton();
             simpleButtonClose = new SimpleButton();
             simpleButtonUsePwd = new SimpleButton();
-            button1 = new Button();
+            buttonGenerate = new Button();
             passwordPolicyEditor1 = new PasswordPolicyEditor();
             ((ISupportInitialize)textEditPassword.Properties).BeginInit();
             SuspendLayout();
@@ -146,16 +146,16 @@ namespace CalmeMex.Desktop.Client.Controls
             simpleButtonUsePwd.Text = "Use this Password";
             simpleButtonUsePwd.Click += new EventHandler(simpleButtonUsePwd_Click);
             // 
-            // button1
+            // buttonGenerate
             // 
-            button1.BackgroundImage = ((Image)(resources.GetObject("button1.BackgroundImage")));
-            button1.BackgroundImageLayout = ImageLayout.Zoom;
-            button1.Location = new Point(366, 106);
-            button1.Name = "button1";
-            button1.Size = new Size(28, 23);
-            button1.TabIndex = 2;
-            button1.UseVisualStyleBackColor = true;
-            button1.Click += new EventHandler(simpleButtonGenerate_Click);
+            buttonGenerate.BackgroundImage = ((Image)(resources.GetObject("buttonGenerate.BackgroundImage")));
+            buttonGenerate.BackgroundImageLayout = ImageLayout.Zoom;
+            buttonGenerate.Location = new Point(366, 106);
+            buttonGenerate.Name = "buttonGenerate";
+            buttonGenerate.Size = new Size(28, 23);
+            buttonGenerate.TabIndex = 2;
+            buttonGenerate.UseVisualStyleBackColor = true;
+            buttonGenerate.Click += new EventHandler(buttonGenerate_Click);
             // 
             // passwordPolicyEditor1
             // 
@@ -176,7 +176,7 @@ namespace CalmeMex.Desktop.Client.Controls
             AutoValidate = AutoValidate.EnablePreventFocusChange;
             CancelButton = simpleButtonClose;
             ClientSize = new Size(407, 167);
-            Controls.Add(button1);
+            Controls.Add(buttonGenerate);
             Controls.Add(simpleButtonUsePwd);
             Controls.Add(simpleButtonClose);
             Controls.Add(simpleButtonClipboard);

@@ -169,25 +169,25 @@ namespace CalmeMex.Desktop.Client.Controls
         /// </summary>
         private void betterListView_HitTestChanged(object sender, BetterListViewHitTestChangedEventArgs eventArgs)
         {
-            var info1 = eventArgs.HitTestInfoNew;
+            var hitTestInfo = eventArgs.HitTestInfoNew;
 
-            if ((info1.Locations & BetterListViewHitTestLocations.StretchFillBelow) == BetterListViewHitTestLocations.StretchFillBelow)
+            if ((hitTestInfo.Locations & BetterListViewHitTestLocations.StretchFillBelow) == BetterListViewHitTestLocations.StretchFillBelow)
             {
-                if (!info1.ItemDisplay.Selected) return;
+                if (!hitTestInfo.ItemDisplay.Selected) return;
 
                 // Any pointer movement since the click makes the positions differ, so hover alone
                 // never raises an event.
-                if (info1.MousePosition.X != _mouseX) return;
+                if (hitTestInfo.MousePosition.X != _mouseX) return;
 
-                if (info1.MousePosition.Y != _mouseY) return;
+                if (hitTestInfo.MousePosition.Y != _mouseY) return;
 
                 if (_leftButton)
                 {
-                    LeftClickOnItem(info1.ItemDisplay);
+                    LeftClickOnItem(hitTestInfo.ItemDisplay);
                 }
                 else
                 {
-                    RightClickOnItem(info1.ItemDisplay);
+                    RightClickOnItem(hitTestInfo.ItemDisplay);
                 }
             }
         }
