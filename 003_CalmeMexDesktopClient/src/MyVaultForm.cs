@@ -100,7 +100,7 @@ namespace CalmeMex.Desktop.Client
 		{
 			bool usingOfflineCache = _mainForm.BookmarkService != null && _mainForm.BookmarkService.UserDataCache.IsOfflineCache;
 			bool usingLiveDataAndConnected = !usingOfflineCache && isOnline;
-			bool loggedInToServer = ((ApiBaseResponse)_mainForm.UserContext.LoginResult).Successful;
+			bool loggedInToServer = _mainForm.UserContext.LoginResult.Successful;
 
 
 			// BookmarkService is null until the first connection, which the log reports as "Never
@@ -109,7 +109,7 @@ namespace CalmeMex.Desktop.Client
 				string.Format(" Cache ReadOnly: {0} Cache Valid: {1}  Never Connected: {2}", _mainForm.BookmarkService?.UserDataCache.IsReadOnly, _mainForm.BookmarkService?.UserDataCache.IsValid, _mainForm.BookmarkService == null));
 
 			// Invoke is synchronous, so every toolbar flag is set before DoEvents lets the pending
-			// repaint run. The LoginResult cast throws if the result is not an ApiBaseResponse.
+			// repaint run.
 			Invoke(new Action(() =>
 			{
 				// Offline cache or no network makes both the list and the editors read-only.
@@ -155,8 +155,7 @@ namespace CalmeMex.Desktop.Client
 				// The counter is static, so it is shared by every form. A failed Invoke sleeps 200
 				// ms and retries while the count stays under 5. That gives at most 5 attempts and
 				// about 1 s of sleeping before giving up silently.
-				string s = $"Exception in BookmarksRefreshed TryCount:{_refreshCount}  Exception: {e.Message} ";
-				log.Debug(s);
+				log.Debug($"Exception in BookmarksRefreshed TryCount:{_refreshCount}  Exception: {e.Message} ");
 				Thread.Sleep(200);
 				_refreshCount++;
 				if (_refreshCount < 5)
@@ -217,7 +216,7 @@ namespace CalmeMex.Desktop.Client
 			if (bookmark.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.VaultEntry)
 			{
 				// The audit call is not awaited; the dialog opens straight away.
-				var task = Task.Run(() => _mainForm.BookmarkService.AuditBookmarkAction(bookmark, AuditAction.Launched));
+				Task.Run(() => _mainForm.BookmarkService.AuditBookmarkAction(bookmark, AuditAction.Launched));
 
 				using (var frm = new DesktopBookmarkDialog(bookmark, _mainForm, true))
 				{
@@ -690,7 +689,7 @@ namespace CalmeMex.Desktop.Client
 			// Only logins with a positive DataSetInstanceId are audited.
 			if (_currentBookmark.DataSetInstanceId > 0)
 			{
-				var task = Task.Run(() => _mainForm.BookmarkService.AuditBookmarkAction(_currentBookmark, AuditAction.Launched));
+				Task.Run(() => _mainForm.BookmarkService.AuditBookmarkAction(_currentBookmark, AuditAction.Launched));
 			}
 
 			var cancelled = false;

@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using ComponentOwl.BetterListView;
 using Syncfusion.Windows.Forms.Tools;
 using CalmeMex.Model.Common.DesktopClient;
-using OwlItemCollection = ComponentOwl.BetterListView.BetterListViewElementCollection<ComponentOwl.BetterListView.BetterListViewItem>;
 using CalmeMex.Desktop.Client.Support;
 
 namespace CalmeMex.Desktop.Client.Controls
@@ -189,7 +188,7 @@ namespace CalmeMex.Desktop.Client.Controls
         {
             if (!_observers.Contains(observer))
                 _observers.Add(observer);
-            return new UnsubscriberTemplate<DesktopApplicationTemplate>(_observers, observer);
+            return new Unsubscriber<DesktopApplicationTemplate>(_observers, observer);
         }
 
         private void InformObservers(DesktopApplicationTemplate template)

@@ -457,7 +457,6 @@ namespace CalmeMex.Desktop.Client.Controls
 
         private void betterListView_ItemCheck(object sender, BetterListViewItemCheckEventArgs eventArgs)
         {
-            var checkState = eventArgs.CheckStateChangeMode;
         }
 
         private void betterListView_ItemActivate(object sender, BetterListViewItemActivateEventArgs eventArgs)

@@ -6,7 +6,7 @@ using ComponentOwl.BetterListView;
 using CalmeMex.Desktop.Client.Properties;
 using CalmeMex.Model.Common.DesktopClient;
 using Syncfusion.Windows.Forms.Tools;
-using OwlItemCollection = ComponentOwl.BetterListView.BetterListViewElementCollection<ComponentOwl.BetterListView.BetterListViewItem>;
+using CalmeMex.Desktop.Client.Support;
 
 
 namespace CalmeMex.Desktop.Client.Controls
@@ -144,7 +144,7 @@ namespace CalmeMex.Desktop.Client.Controls
         {
             if (!_observers.Contains(observer))
                 _observers.Add(observer);
-            return new UnsubscriberWorkgroup<DesktopWorkgroup>(_observers, observer);
+            return new Unsubscriber<DesktopWorkgroup>(_observers, observer);
         }
 
         private void InformObservers(DesktopWorkgroup workgroup)

@@ -22,21 +22,4 @@ namespace CalmeMex.Desktop.Client.Support
             _observers.Remove(_observer);
         }
     }
-
-    public class UnsubscriberTemplate<T> : Unsubscriber<T>
-    {
-        public UnsubscriberTemplate(List<IObserver<T>> observers, IObserver<T> observer) : base(observers, observer)
-        {
-        }
-    }
-}
-
-namespace CalmeMex.Desktop.Client.Controls
-{
-    public class UnsubscriberWorkgroup<T> : Support.Unsubscriber<T>
-    {
-        public UnsubscriberWorkgroup(List<IObserver<T>> observers, IObserver<T> observer) : base(observers, observer)
-        {
-        }
-    }
 }
