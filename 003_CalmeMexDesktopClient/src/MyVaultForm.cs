@@ -694,8 +694,8 @@ namespace CalmeMex.Desktop.Client
 
 			var cancelled = false;
 
-			// A null template, a desktop application or a vault entry uses the desktop dialog; everything
-			// else uses the web dialog.
+			// A null template, a desktop application or a vault entry uses the desktop dialog;
+			// everything else uses the web dialog.
 			if (_currentBookmark.ApplicationTemplate == null || _currentBookmark.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.DesktopApplication || _currentBookmark.ApplicationTemplate.TemplateTypeId == DesktopApplicationTemplate.VaultEntry)
 			{
 				using (var frm = new DesktopBookmarkDialog(_currentBookmark, _mainForm, EditorsAreReadOnly))
